@@ -1,0 +1,577 @@
+Option Explicit On
+Option Infer Off
+Imports System.IO
+
+' Class clase_crc
+Public Class clsCRC16
+
+#Region "Miembros privados"
+
+    '' * High order byte table
+    '' *
+    '' * The following two tables contain the high and low-order bytes of
+    '' * the CRC - 16 register with every possible 8 - bit byte
+    '' * has been used to exclusive - OR the low - order byte
+    '' * of the register *
+    '' * Table of CRC values for high order byte */
+
+    Private auchCRCHi() As Byte
+
+    '/* Table of CRC values for low order byte */
+    Private auchCRCLo() As Byte
+
+#End Region       '/* End of private members */
+
+#Region "Constructores"
+
+    '/* Class Constructor */
+    Public Sub New()
+        '; Reset the class members */
+
+        auchCRCHi = New Byte() _
+        {0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         0, 193, 129, 64, 1, 192, 128, 65, _
+         1, 192, 128, 65, 0, 193, 129, 64}
+
+        auchCRCLo = New Byte() _
+        {0, 192, 193, 1, 195, 3, 2, 194, 198, 6, 7, 199, 5, 197, 196, 4,
+         204, 12, 13, 205, 15, 207, 206, 14, 10, 202, 203, 11, 201, 9, 8, 200,
+         216, 24, 25, 217, 27, 219, 218, 26, 30, 222, 223, 31, 221, 29, 28, 220,
+         20, 212, 213, 21, 215, 23, 22, 214, 210, 18, 19, 211, 17, 209, 208, 16,
+         240, 48, 49, 241, 51, 243, 242, 50, 54, 246, 247, 55, 245, 53, 52, 244,
+         60, 252, 253, 61, 255, 63, 62, 254, 250, 58, 59, 251, 57, 249, 248, 56,
+         40, 232, 233, 41, 235, 43, 42, 234, 238, 46, 47, 239, 45, 237, 236, 44,
+         228, 36, 37, 229, 39, 231, 230, 38, 34, 226, 227, 35, 225, 33, 32, 224,
+         160, 96, 97, 161, 99, 163, 162, 98, 102, 166, 167, 103, 165, 101, 100, 164,
+         108, 172, 173, 109, 175, 111, 110, 174, 170, 106, 107, 171, 105, 169, 168, 104,
+         120, 184, 185, 121, 187, 123, 122, 186, 190, 126, 127, 191, 125, 189, 188, 124,
+         180, 116, 117, 181, 119, 183, 182, 118, 114, 178, 179, 115, 177, 113, 112, 176,
+         80, 144, 145, 81, 147, 83, 82, 146, 150, 86, 87, 151, 85, 149, 148, 84,
+         156, 92, 93, 157, 95, 159, 158, 94, 90, 154, 155, 91, 153, 89, 88, 152,
+         136, 72, 73, 137, 75, 139, 138, 74, 78, 142, 143, 79, 141, 77, 76, 140,
+         68, 132, 133, 69, 135, 71, 70, 134, 130, 66, 67, 131, 65, 129, 128, 64}
+
+    End Sub
+
+#End Region    '/* End of constructores */
+
+#Region "Metodos Publicos"
+
+    '/* Esta funcion calcula el CRC de cualquier trama, partiendo de
+    '* FirstByte hasta nBytes, y utiliza las tablas registradas al crear la clase.
+    '*
+    '* IN: nBytes - numero de bytes a calcular
+    '*     FirstByte - El primer byte a calcular CRC
+    '*
+    '* RETURN: el CRC           */
+
+    Public Function CRC16(ByVal ByteVector() As Byte, Optional ByVal nBytes As UInt16 = 0, Optional ByVal FirstByte As UInt16 = 0) As UInt16
+        Dim i As Integer
+        Dim uchCRCHi As Byte = &HFF    '; /* high byte of CRC initialized */
+        Dim uchCRCLo As Byte = &HFF    '; /* low byte of CRC initialized */
+        Dim uIndex As Integer
+        Dim uSavHi As Byte
+        Dim uSavLo As Byte
+
+        i = FirstByte   ' as Integer
+
+        ' With nBytes 0 the count is UBound minus FirstByte, which leaves out the last element: a
+        ' 10-byte array from 0 covers indices 0 to 8. An empty array gives -1, which overflows the
+        ' UInt16.
+        If nBytes = 0 Then
+            nBytes = UBound(ByteVector) - FirstByte
+        Else
+            ' A non-zero nBytes acts as an end index, not a count: nBytes 10 with FirstByte 2
+            ' covers indices 2 to 9. nBytes below FirstByte overflows the UInt16 subtraction.
+            nBytes = nBytes - FirstByte
+        End If
+
+        Do While (nBytes > 0)
+            nBytes = nBytes - 1
+            ' uIndex is the high register byte XOR the data byte, always 0 to 255, so both tables
+            ' must hold 256 entries.
+            uIndex = uchCRCHi Xor ByteVector(i)   '; /* calculate the CRC */
+            i = i + 1
+            ' Both new register bytes come from the old register, so uchCRCLo must not be
+            ' overwritten before this line.
+            uSavHi = uchCRCLo Xor auchCRCHi(uIndex)    'As Byte
+            uSavLo = auchCRCLo(uIndex)
+
+            uchCRCHi = uSavHi
+            uchCRCLo = uSavLo
+
+        Loop
+
+        ' The high register byte goes to the upper 8 bits, e.g. 0x12 and 0x34 give 0x1234.
+        CRC16 = (Convert.ToUInt16(uchCRCHi) << 8) Or uchCRCLo
+
+    End Function
+
+#End Region       '/* End of public methods */
+
+
+End Class
+Public Class clsDescompliaCP121
+
+#Region "Miembros Globales"
+
+    Public Advertencias As New List(Of String)
+    Private CRC As New clsCRC16 'As clsCRC16
+    Private BN() As Byte ' Binary Nodo in BYTEs, just few lines
+    Private LC As S_locales
+
+    ''' <summary>
+    ''' Header at file start: CRC at 0, Id at 2, COM2 config at 3, baud at 4, delays at 6 and 7,
+    ''' size at 8, date at 10, menu length at 12; code begins at 16.
+    ''' </summary>
+    Structure S_Encabezado
+        Dim CRC As UInt16
+        Dim IdPLC As Byte
+        Dim Com2Cfg As String
+        Dim Com2Bau As Integer
+        Dim Com1Dem As Byte
+        Dim Com2Dem As Byte
+        Dim Tamaño As Integer
+        Dim FechaPr As String
+        Dim MenuLng As Integer
+    End Structure
+
+    Private Structure S_locales
+        Public Descriptor As ClassInstDesc.Descriptor
+        Dim Head As S_Encabezado
+        Dim JmpLbl As List(Of String)
+        Dim JmpAdr As List(Of UInt16)
+        Public FEQ_sm As List(Of String)
+        Public FEQ_na As List(Of String)
+
+    End Structure
+
+#End Region
+
+    Public Sub New()
+        LC.JmpAdr = New List(Of UInt16)
+        LC.JmpLbl = New List(Of String)
+        LC.FEQ_sm = New List(Of String)
+        LC.FEQ_na = New List(Of String)
+    End Sub
+
+    Public Property Descriptor() As ClassInstDesc.Descriptor
+        Get
+            Return LC.Descriptor
+        End Get
+        Set(value As ClassInstDesc.Descriptor)
+            LC.Descriptor = value
+            ' The FEQ lists are rebuilt only here, so a later change to CadenaFEqu is not seen
+            ' until Descriptor is set again.
+            ExtractFEQ()
+        End Set
+    End Property
+
+    Public Function Descompila(ByVal FName As String) As String
+        Dim Out As String
+        Dim Sout As String
+        Dim ln() As String
+        Dim i As Integer
+        Dim Cad As String
+        Dim Opc As UInt16
+        Dim Tmp As String
+        Dim Obj As ClassInstDesc.ClassSubInstruccion
+        Dim Dec As Integer     ' decimal point readjust of nodo var
+        Dim AVal As Integer    ' auxiliar
+        Dim LVal As Long       ' auxiliar
+        Dim FVal As Single     ' auxiliar
+        Dim Des As DateTime
+        Dim Tms() As String
+        Dim Msk As ClassInstDesc.Descriptor.s_Param_compil
+        Dim iVar As Integer
+        Dim FVar As Integer
+        Dim Tipo As String
+        Dim SVal As Int16
+        Dim DVal As Double
+        Dim SGLE As Single
+
+        If Not IO.File.Exists(FName) Then Return Nothing
+
+        ' The header reads below need at least 14 bytes, or BitConverter throws.
+        BN = File.ReadAllBytes(FName)
+
+        '--- Converts file's header
+        LC.Head.CRC = BitConverter.ToUInt16(BN, 0)
+
+        LC.Head.IdPLC = BN(2)    ' gets  Id
+
+        ' COM2 configuration [parity, data, stop, baudrate]
+        Select Case (BN(3) And &H3)   'bit0, bit1: parity
+            Case 0
+                Tmp = "n,"
+            Case 1
+                Tmp = "o,"
+            Case 2
+                Tmp = "e,"
+            Case 3
+                Tmp = "m,"
+        End Select
+
+        If (BN(3) And &H100) = 0 Then   'bit8: data
+            Tmp = Tmp & "1"
+        Else
+            Tmp = Tmp & "2"
+        End If
+        LC.Head.Com2Cfg = Tmp
+
+        LC.Head.Com2Bau = BitConverter.ToUInt16(BN, 4)      ' baudrate
+
+        LC.Head.Com1Dem = BN(6)    ' demoras
+        LC.Head.Com2Dem = BN(7)
+        LC.Head.Tamaño = BitConverter.ToUInt16(BN, 8)      ' File's size
+
+        ' Packed as an MS-DOS date: bits 0-4 day, 5-8 month, 9-15 years since 1980. Day and month
+        ' are printed without padding.
+        AVal = BitConverter.ToUInt16(BN, 10)        'Date of compilation
+        i = AVal And &H1F      'Day
+        Tmp = i.ToString & "/"
+        i = (AVal >> 5) And &HF    'Month
+        Tmp = Tmp & i.ToString & "/"
+        i = ((AVal >> 9) And &H7F) + 1980
+        LC.Head.FechaPr = Tmp & i.ToString
+        LC.Head.MenuLng = BitConverter.ToUInt16(BN, 12)
+
+        ' print header 
+        '
+        Out = "; Ralvovel S.R.L." & VbCrLf
+        Out = Out & "; --------------------------------------------------" & VbCrLf
+        Out = Out & ";  " & VbCrLf
+        Out = Out & "; Descompilado el " & Now.Date.ToString() & VbCrLf
+        Out = Out & "; --------------------------------------------------" & VbCrLf
+        Out = Out & "; Fecha prog. " & LC.Head.FechaPr & VbCrLf
+        Out = Out & "; Config. COM2 " & LC.Head.Com2Bau.ToString & "," & LC.Head.Com2Cfg & VbCrLf
+        Out = Out & ";  " & VbCrLf
+        Out = Out & "; --------------------------------------------------" & VbCrLf
+        Out = Out & ";  " & VbCrLf
+
+
+        ' Jump lists are per file; without clearing, labels from an earlier file would attach to
+        ' matching offsets here.
+        LC.JmpLbl.Clear()
+        LC.JmpAdr.Clear()
+
+        ' 10 raised to DecTP, e.g. DecTP 2 gives 100. Descriptor must be assigned before
+        ' Descompila is called.
+        Dec = 10 ^ LC.Descriptor.ParaCmpl.DecTP
+
+        iVar = 16 ' offset to BN start after header  '
+        ' Last offset before the trailing menu block of MenuLng bytes, e.g. a 200-byte file with
+        ' MenuLng 40 stops at 159.
+        FVar = BN.Length - 1 - (LC.Head.MenuLng)
+
+        While (iVar <= FVar)
+
+            ' Start offset of this instruction, kept for the jump-label match.
+            AVal = iVar
+            Opc = BitConverter.ToUInt16(BN, iVar)
+            iVar = iVar + 2
+
+            Obj = Opc2SbI(Opc)
+
+            If IsNothing(Obj) Then   'No existe esa OpCode
+                ' The reported offset is two past the opcode's start, since iVar has already moved
+                ' over it.
+                Sout = "No se puede descompilar el valor 0x" & Hex(Opc) & " @ " & iVar.ToString
+                MessageBox.Show(Sout, "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                ' Decoding stops at the first unknown opcode and returns the text built so far,
+                ' unlike the Nothing returned for a missing file.
+                Return Out
+            End If
+
+            Tmp = vbTab & vbTab & Obj.NombreRaiz & " "    'Defoult 2 tabs
+            ' The name must contain "__"; the part after it lists operand types in the order their
+            ' bytes follow the opcode.
+            ln = Split(Obj.Nombre, "__")   ' better rigth side 
+            ' Variables orders are separated with commas or ends 
+            If ln(1).EndsWith(",") Then ln(1) = ln(1).Substring(0, ln(1).Length - 1)  'Remove end comma 
+            ln = Split(ln(1), ",")
+
+            ' Widths per type: Byte and LongHex 1, Long and Single 4, the rest 2. A width that
+            ' differs from the compiled file misaligns every following opcode.
+            For i = 0 To ln.Length - 1
+
+                Select Case ln(i)
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Byte).ToUpper
+                        Tmp = Tmp & BN(iVar).ToString & ", "
+                        iVar = iVar + 1
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_CadenaTextoTP).ToUpper
+
+                        ' With flg_tp the first operand prints as a "tp" name and the second as a
+                        ' scaled value with no trailing comma; a later operand of this type prints
+                        ' nothing but still consumes 2 bytes.
+                        If (Obj.Flags And ClassInstDesc.ClassSubInstruccion.parametro.flg_tp) = ClassInstDesc.ClassSubInstruccion.parametro.flg_tp Then
+                            Select Case i
+                                Case 0
+                                    Tmp = Tmp & "tp" & BitConverter.ToInt16(BN, iVar).ToString & ", "
+                                Case 1
+                                    SVal = BitConverter.ToInt16(BN, iVar)
+                                    ' Division gives a floating result, e.g. raw 1234 with Dec 100
+                                    ' prints 12.34, using the current culture's decimal mark.
+                                    Tmp = Tmp & (SVal / Dec).ToString
+                            End Select
+                        Else
+                            Tmp = Tmp & BitConverter.ToInt16(BN, iVar).ToString & ", "
+                        End If
+                        iVar = iVar + 2
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Long).ToUpper
+                        Tmp = Tmp & BitConverter.ToInt32(BN, iVar).ToString & ", "
+                        iVar = iVar + 4
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_LongHex).ToUpper
+                        Tmp = Tmp & BN(iVar).ToString & ", "
+                        iVar = iVar + 1
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Single).ToUpper
+                        SGLE = BitConverter.ToSingle(BN, iVar)
+                        Sout = SGLE.ToString
+                        ' ToString follows the current culture, so the decimal mark may be a
+                        ' comma; both are checked before ".0" is added.
+                        If Not (Sout.Contains(".") Or Sout.Contains(",")) Then Sout = Sout & ".0" ' Esto es para que lo reconozca como single y no int
+                        ' ya que eso puede traer problemas en categorar el cambio entre OpCodes
+                        Tmp = Tmp & Sout & ", "
+                        iVar = iVar + 4
+
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil) & ", "
+                        iVar = iVar + 2
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg) & ", "
+                        iVar = iVar + 2
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto) & ", "
+                        iVar = iVar + 2
+
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS) & ", "
+                        iVar = iVar + 2
+
+                    ' Consumes no bytes and prints nothing; VB does not fall through into the
+                    ' e_RegTMR case below.
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_None).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR) & ", "
+                        iVar = iVar + 2
+
+                    Case Else
+                        ' An unknown type name consumes no bytes, so later operands are read from
+                        ' the same offset; the descriptor must name every operand type it uses.
+                        Debug.Print(ln(i))
+
+                End Select
+
+            Next
+
+            Tmp = Tmp.TrimEnd
+            ' Drops the comma left by the last operand.
+            If Tmp.EndsWith(",") Then Tmp = Tmp.Substring(0, Tmp.Length - 1)
+
+            If LC.JmpAdr.Count Then
+
+                ' A label is attached only when a jump naming this address was decoded earlier, so
+                ' only forward jumps get one. The match uses the raw stored address, which must
+                ' equal the instruction's file offset counted from the header start.
+                i = LC.JmpAdr.IndexOf(AVal)
+                If i >= 0 Then
+                    ' Aca viene la autocorreccion del espaciado, en si no se calcula, se sabe que si pasa los tres 
+                    ' se tiene que arreglar sumando un caracter o x'0d'
+                    If LC.JmpLbl(i).Length >= 4 Then Tmp = Tmp.Replace(vbTab & vbTab, vbTab)
+                    Tmp = LC.JmpLbl(i) & Tmp
+                End If
+            End If
+
+            Out = Out & Tmp & VbCrLf
+            iVar = iVar - 1
+            iVar += 1
+
+        End While
+
+        Return Out
+
+    End Function 'Descompila
+
+    ''' <summary>
+    ''' D is Int16, so an operand offset above 32767 overflows when iVar is passed in.
+    ''' </summary>
+    Private Function Dir2Name(ByVal D As Int16, ByVal T As ClassInstDesc.ClassSubInstruccion.E_TipoVariable) As String
+
+        Dim Dir As UInt16
+        Dim Aux As UInt16
+        Dim Cnt As UInt16
+
+        Dir2Name = ""
+
+        Select Case T
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil
+                Dir = BitConverter.ToUInt16(BN, D)    'get value
+                ' Low 4 bits are the bit number and the upper 12 the area address, e.g. 0x0123
+                ' names address 0x12 (18), bit 3.
+                Cnt = Dir And &HF   ' gets counter
+                Aux = Dir >> 4     ' gets area
+                Dir2Name = AreaDePertenencia(Aux)
+                Dir2Name = Dir2Name & "." & Cnt.ToString
+
+
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg
+                Dir = BitConverter.ToUInt16(BN, D)
+                Dir2Name = AreaDePertenencia(Dir)
+
+
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto    ' O OJO
+                ' tratado como salto, solo funciona si lleva sufijo L_
+                ' se espera "#L_####" where ellos son direcciones hexadecimales
+                Dir = BitConverter.ToUInt16(BN, D)
+                ' The raw address is kept for that match, while the label shows it minus
+                ' OffsetJumps in hex, e.g. raw 0x50 with OffsetJumps 0x10 gives "L_40".
+                LC.JmpAdr.Add(Dir)
+                Dir = Dir - LC.Descriptor.ParaCmpl.OffsetJumps
+                Dir2Name = "L_" & Hex(Dir)
+                LC.JmpLbl.Add(Dir2Name)
+
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS
+                Dir = BitConverter.ToUInt16(BN, D)
+                Dir2Name = AreaDePertenencia(Dir)
+
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR
+                Dir = BitConverter.ToUInt16(BN, D)
+                Dir2Name = AreaDePertenencia(Dir)
+
+        End Select
+    End Function
+
+    ' Gets sub instruction with the OpCode
+    ' 
+    Private Function Opc2SbI(ByVal Opc As UInt16) As ClassInstDesc.ClassSubInstruccion
+        Dim Inst As ClassInstDesc.ClassInstruccion
+        Dim SInst As ClassInstDesc.ClassSubInstruccion
+
+        ' The first sub-instruction with this opcode wins; Nothing if none matches, which the
+        ' caller treats as a decode error.
+        For Each Inst In LC.Descriptor.Inst.Values
+            For Each SInst In Inst.SubInstr.Values
+                If SInst.OpC = Opc Then Return SInst
+            Next
+        Next
+
+        Return Nothing
+    End Function
+
+    Private Function AreaDePertenencia(ByVal Arg As UInt16) As String
+        ' returns the name of a var in the PLC, using F.M. Areas
+        Dim Ind As Integer
+        Dim Tmp As String
+
+        With LC.Descriptor.ParaCmpl
+            ' Areas lie back to back in the order V, M, I, Q, AI, AQ, SM, TP, CT and each name
+            ' carries the offset inside its area, e.g. AreaV 100 and AreaM 50 make 120 "m20".
+            ' Addresses past CT give "?".
+            If Arg < .AreaV Then
+                Return "v" & Arg.ToString
+            ElseIf Arg < (.AreaV + .AreaM) Then
+                Return "m" & (Arg - .AreaV).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI) Then
+                Return "i" & (Arg - .AreaM - .AreaV).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ) Then
+                Return "q" & (Arg - .AreaM - .AreaV - .AreaI).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ + .AreaAI) Then
+                Return "ai" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ + .AreaAI + .AreaAQ) Then
+                Return "aq" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ - .AreaAI).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ + .AreaAI + .AreaAQ + .AreaSM) Then
+
+                ' An sm address listed in the FEQ table is shown by its name; FEQ_sm and FEQ_na
+                ' are parallel, so one index serves both.
+                Tmp = "sm" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ - .AreaAI - .AreaAQ).ToString
+                Ind = LC.FEQ_sm.IndexOf(Tmp)
+                If Ind >= 0 Then
+                    Return LC.FEQ_na(Ind)
+                Else
+                    Return "sm" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ - .AreaAI - .AreaAQ).ToString
+                End If
+
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ + .AreaAI + .AreaAQ + .AreaSM + .AreaTP) Then
+                Return "tp" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ - .AreaAI - .AreaAQ - .AreaSM).ToString
+            ElseIf Arg < (.AreaV + .AreaM + .AreaI + .AreaQ + .AreaAI + .AreaAQ + .AreaSM + .AreaTP + .AreaCT) Then
+                Return "ct" & (Arg - .AreaM - .AreaV - .AreaI - .AreaQ - .AreaAI - .AreaAQ - .AreaSM - .AreaTP).ToString
+            Else
+                Return "?"
+            End If
+
+        End With
+
+    End Function
+
+    ' Summary description for String 
+    '--------------------------------------------------------------------
+    ' Carga los FEQ a partir de las strings en formato
+    '  CV1|NODO_SM41¨CNT1Ç$DEF$|NODO_SM42¨CNT2Ç$DEF$|
+    '   NombreArea1¨Etiq1Ç..|NombreArea2¨Etiq2Ç..||
+    Private Sub ExtractFEQ()
+        Dim ln() As String
+        Dim ld() As String
+        Dim i As Integer
+        Dim k As Integer
+        Dim Tmp As String
+
+        LC.FEQ_sm.Clear()
+        LC.FEQ_na.Clear()
+
+        ln = Split(LC.Descriptor.CadenaFEqu, "|")
+
+        ' The last piece is skipped, matching a string that ends in "|". Each other piece must
+        ' contain "Ç", or ld(1) is out of range.
+        For i = 0 To ln.Length - 2
+
+            ' Text before "Ç" becomes the display name and text after it, up to "¨", the key
+            ' matched against "smN"; one Add to each list keeps them parallel.
+            ld = Split(ln(i), "Ç")          ' separa area de nombre virtual
+            LC.FEQ_na.Add(ld(0))            ' Cloca un area 
+
+
+            ld = Split(ld(1), "¨")          ' separa NV (nombre virtual) de NR (Nombre real)
+            Tmp = ld(0)
+            LC.FEQ_sm.Add(Tmp)
+
+        Next
+
+    End Sub
+
+End Class
