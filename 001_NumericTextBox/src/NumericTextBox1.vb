@@ -154,7 +154,7 @@ Public Class NumericTextBox1
 
         Get
             Try
-                Return Convert.ToDecimal(Me.Text)
+                Return Convert.ToDecimal(Me.Text.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
             Catch ex As Exception
                 Return 0D
             End Try
@@ -401,11 +401,11 @@ Public Class NumericTextBox1
 
     Private Sub NumericTextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
-        Select Case e.KeyData
+        Select Case e.KeyCode
 
             Case Keys.Up
 
-                Dim num = Val(Me.Text)
+                Dim num = Val(Me.Text.Replace(",", "."))
                 If e.Shift Then num += 10 Else num += 1
                 ' A step that would pass the limit is dropped, not clamped. With MaxVal 10 and
                 ' text "9.5", Up leaves the text as it is.
@@ -417,7 +417,7 @@ Public Class NumericTextBox1
 
             Case Keys.Down
 
-                Dim num = Val(Me.Text)
+                Dim num = Val(Me.Text.Replace(",", "."))
                 If e.Shift Then num -= 10 Else num -= 1
                 If Me._UseMaxMin Then If num < Me._MinVal Then Exit Select
                 Me.Text = num.ToString
