@@ -334,7 +334,14 @@ Public Class ClassSubInstruccion
         Incondicional = &H1000
         Hide_LDR_Menu = &H2000
         HasHiddenArg = &H4000
+        Acepta_CTE_Decimal = &H8000
         TP_0d = &H10000
+        ' Nombres que usa el compilador para los mismos bits (sin GetName sobre E_FLAGS).
+        F_JMP = Is_Jump
+        F_RET = Is_Ret
+        F_END = Is_End
+        F_CALL = Is_Call
+        PtoDec = TP_0d      'Constante de TP sin decimales: no se escala por 10^DecTP
     End Enum
 
     Enum E_Grupo
@@ -355,6 +362,7 @@ Public Class ClassSubInstruccion
         PID
         HMI
         SBR
+        CADENA              'Acepta argumentos de texto entre comillas
     End Enum
 
     ''' <summary>
@@ -363,8 +371,8 @@ Public Class ClassSubInstruccion
     ''' </summary>
     Enum E_TipoVariable
         No = 0
-        Dig           'Primer NIBBLE
-        Bte             'Segundo Nibble (1 Byte en total)
+        BOOL          'Primer NIBBLE
+        [BYTE]          'Segundo Nibble (1 Byte en total)
         Int            'Tres Nibbles (2 Bytes)
         Lng              'Cuatro Nibbles (4 Bytes)
         Sng              'Ocho Nibbles (8 Bytes)
@@ -372,8 +380,8 @@ Public Class ClassSubInstruccion
         C16             'Dos Bytes Concatenados
         C32
         Cf              'Un carácter
-        Lbl             'Es un Label,
-        Txt            'Es una String, (Cadena de texto)
+        JUMPTO          'Es un Label,
+        TEXTO          'Es una String, (Cadena de texto)
     End Enum
 
     Structure S_Local
