@@ -320,21 +320,21 @@ Public Class clsDescompliaCP121
             If ln(1).EndsWith(",") Then ln(1) = ln(1).Substring(0, ln(1).Length - 1)  'Remove end comma 
             ln = Split(ln(1), ",")
 
-            ' Widths per type: Byte and LongHex 1, Long and Single 4, the rest 2. A width that
+            ' Widths per type: BYTE and C8 1, C32 and CF 4, the rest 2. A width that
             ' differs from the compiled file misaligns every following opcode.
             For i = 0 To ln.Length - 1
 
                 Select Case ln(i)
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Byte).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.[BYTE]).ToUpper
                         Tmp = Tmp & BN(iVar).ToString & ", "
                         iVar = iVar + 1
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_CadenaTextoTP).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.C16).ToUpper
 
                         ' With flg_tp the first operand prints as a "tp" name and the second as a
                         ' scaled value with no trailing comma; a later operand of this type prints
                         ' nothing but still consumes 2 bytes.
-                        If (Obj.Flags And ClassInstDesc.ClassSubInstruccion.parametro.flg_tp) = ClassInstDesc.ClassSubInstruccion.parametro.flg_tp Then
+                        If (Obj.Flags And ClassInstDesc.ClassSubInstruccion.E_FLAGS.Is_Tp) = ClassInstDesc.ClassSubInstruccion.E_FLAGS.Is_Tp Then
                             Select Case i
                                 Case 0
                                     Tmp = Tmp & "tp" & BitConverter.ToInt16(BN, iVar).ToString & ", "
@@ -349,15 +349,15 @@ Public Class clsDescompliaCP121
                         End If
                         iVar = iVar + 2
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Long).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.C32).ToUpper
                         Tmp = Tmp & BitConverter.ToInt32(BN, iVar).ToString & ", "
                         iVar = iVar + 4
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_LongHex).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.C8).ToUpper
                         Tmp = Tmp & BN(iVar).ToString & ", "
                         iVar = iVar + 1
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Single).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.CF).ToUpper
                         SGLE = BitConverter.ToSingle(BN, iVar)
                         Sout = SGLE.ToString
                         ' ToString follows the current culture, so the decimal mark may be a
@@ -368,27 +368,27 @@ Public Class clsDescompliaCP121
                         iVar = iVar + 4
 
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil).ToUpper
-                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil) & ", "
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.BOOL).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.BOOL) & ", "
                         iVar = iVar + 2
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg).ToUpper
-                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg) & ", "
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.INT).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.INT) & ", "
                         iVar = iVar + 2
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto).ToUpper
-                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto) & ", "
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.JUMPTO).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.JUMPTO) & ", "
                         iVar = iVar + 2
 
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS).ToUpper
-                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS) & ", "
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.LNG).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.LNG) & ", "
                         iVar = iVar + 2
 
                     ' Consumes no bytes and prints nothing; VB does not fall through into the
-                    ' e_RegTMR case below.
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_None).ToUpper
-                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR).ToUpper
-                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR) & ", "
+                    ' SNG case below.
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.No).ToUpper
+                    Case LC.Descriptor.E_TipoVariable(ClassInstDesc.ClassSubInstruccion.E_TipoVariable.SNG).ToUpper
+                        Tmp = Tmp & Dir2Name(iVar, ClassInstDesc.ClassSubInstruccion.E_TipoVariable.SNG) & ", "
                         iVar = iVar + 2
 
                     Case Else
@@ -440,7 +440,7 @@ Public Class clsDescompliaCP121
         Dir2Name = ""
 
         Select Case T
-            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Coil
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.BOOL
                 Dir = BitConverter.ToUInt16(BN, D)    'get value
                 ' Low 4 bits are the bit number and the upper 12 the area address, e.g. 0x0123
                 ' names address 0x12 (18), bit 3.
@@ -450,12 +450,12 @@ Public Class clsDescompliaCP121
                 Dir2Name = Dir2Name & "." & Cnt.ToString
 
 
-            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Reg
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.INT
                 Dir = BitConverter.ToUInt16(BN, D)
                 Dir2Name = AreaDePertenencia(Dir)
 
 
-            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_Salto    ' O OJO
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.JUMPTO    ' O OJO
                 ' tratado como salto, solo funciona si lleva sufijo L_
                 ' se espera "#L_####" where ellos son direcciones hexadecimales
                 Dir = BitConverter.ToUInt16(BN, D)
@@ -466,11 +466,11 @@ Public Class clsDescompliaCP121
                 Dir2Name = "L_" & Hex(Dir)
                 LC.JmpLbl.Add(Dir2Name)
 
-            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegSMS
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.LNG
                 Dir = BitConverter.ToUInt16(BN, D)
                 Dir2Name = AreaDePertenencia(Dir)
 
-            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.e_RegTMR
+            Case ClassInstDesc.ClassSubInstruccion.E_TipoVariable.SNG
                 Dir = BitConverter.ToUInt16(BN, D)
                 Dir2Name = AreaDePertenencia(Dir)
 
