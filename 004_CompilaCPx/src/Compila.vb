@@ -1153,7 +1153,7 @@ Public Class Compila
 
                 If IsNothing(EQ.Variable) Then
                     EQ = Nothing
-                    EQ = AnalArg(Arg(i))
+                    EQ = AnalArg(Arg(i)) : NomAux = ArgOrg
                     If UltimoError.NumLinea = -1 Then
                         'ERR: (NO VALIDA ARG) VER SI ES UN ARG PENDIENTE DE DECLARACION (UNA CTE NO EMITIO ERR) 
                         'Un label o un text por ejemplo
@@ -2549,7 +2549,7 @@ Public Class Compila
             If Fast Then
                 For i As Integer = 0 To ln.Length - 1
                     If i = 0 Then
-                        l = l.Substring(0, l.IndexOf(ln(0)))
+                        l = l.Substring(0, l.ToUpper.IndexOf(ln(0)))
                         Arg.Largo = Rt.Length
                         Arg.Comienzo = l.Length
                         Arg.GrpColor = E_GrupoColores.KeyWord
@@ -2568,7 +2568,7 @@ Public Class Compila
                 Rto = InstByArg(ln, Desc.Inst.Item(ln(0)), 1)
                 If IsNothing(Rto.SI) Then Return R
                 R.InstIndex = nF
-                l = l.Substring(0, l.IndexOf(ln(0)))
+                l = l.Substring(0, l.ToUpper.IndexOf(ln(0)))
                 Arg.Largo = Rt.Length
                 Arg.Comienzo = l.Length
                 Arg.GrpColor = E_GrupoColores.KeyWord
@@ -2618,7 +2618,7 @@ Public Class Compila
             R.InstIndex = nF
             ' The search for the instruction starts after the label, so a label that contains the
             ' instruction name is not mistaken for it.
-            l = l.Substring(0, l.IndexOf(ln(1), ln(0).Length))
+            l = l.Substring(0, l.ToUpper.IndexOf(ln(1), ln(0).Length))
             Arg.Largo = Rt.Length
             Arg.Comienzo = l.Length
             Arg.GrpColor = E_GrupoColores.KeyWord
