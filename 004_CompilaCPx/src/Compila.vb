@@ -847,7 +847,7 @@ Public Class Compila
                 End If
                 If ar(1) = [Enum].GetName(GetType(ClassSubInstruccion.E_TipoVariable), ClassSubInstruccion.E_TipoVariable.SNG).ToUpper Then
                     Sig = [Enum].GetName(GetType(ClassSubInstruccion.E_TipoVariable), ClassSubInstruccion.E_TipoVariable.CF).ToUpper
-                    arg.NumBytes = 4
+                    arg.NumBytes = 4 : arg.Talla = ClassEQU.ClassEQU.E_Talla.SNG
                 End If
 
                 ' The argument list is changed before the lookup so that the constant's new size
