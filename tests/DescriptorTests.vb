@@ -88,4 +88,45 @@ Public Class DescriptorTests
         Assert.Equal(-1, New Descriptor().ModeloPLC_Cargado)
     End Sub
 
+#If IDA_Y_VUELTA Then
+    ' Necesita las referencias de Tests.vbproj a 004 y 005 (se activa con <DefineConstants>IDA_Y_VUELTA</DefineConstants>).
+    ' Compila (004) escribe el .obj y clsDescompliaCP121 (005) lo lee con el mismo descriptor: las
+    ' mismas instrucciones y operandos (las direcciones salen como área + número, las etiquetas como
+    ' L_ + desplazamiento en hex y las SM de palabra con su nombre de FEQU).
+    <Fact>
+    Public Sub ProgramaCompiladoSeDescompilaIgual()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dsc_ida_vuelta")
+        Directory.CreateDirectory(dir)
+        Dim prog() As String = {"LD i0.0", "AND m1.3", "OUT q0.1", "LD PULSO_1S", "SET q0.2", "MOV 100, v1",
+            "MOV v1, v2", "MOV SEGUNDOS, v5", "MOV 100000, TOTAL", "MOV 2.5, NIVEL", "MOV 5, NIVEL", "BMOV v1, v20, 8",
+            "TON tp1, 2.5", "TON tp2, v3", "CALL SUB1", "JMP FIN", "LD i0.1", "FIN END", "SUB1 LD i0.2", "RET"}
+        Dim fte As New List(Of String) From {"[DESCRIPTION]", "CPU=CP121", "ID=1", "ROM=100", "[SECTION EQU]",
+            "TOTAL EQU v10¨lng", "NIVEL EQU v12¨sng", "[SECTION PROGRAM]"}
+        For i As Integer = 0 To prog.Length - 1
+            fte.Add(i.ToString("00000") & If(prog(i).StartsWith("FIN") Or prog(i).StartsWith("SUB1"), "000 ", "001 ") & prog(i).Replace(" ", vbTab))
+        Next
+        File.WriteAllLines(Path.Combine(dir, "ida.txt"), fte, Text.Encoding.Default)
+        Dim c As New CompilaCPx.Compila
+        Assert.True(c.LoadDescriptor(Dsc("CP121_ROM_100.DSC")))
+        Assert.True(c.LoadFuente(Path.Combine(dir, "ida.txt")))
+        Assert.True(c.CompilarAhora(False, True))
+
+        Dim dc As New Nodo_GSM_Prog.clsDescompliaCP121 With {.Descriptor = c.Desc}
+        Dim txt As String = Nothing
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        ' Un opcode desconocido abriría un MessageBox: el hilo no debe quedar esperando.
+        Dim h As New Threading.Thread(Sub()
+                                          Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+                                          txt = dc.Descompila(c.ArchivoCompilado)
+                                      End Sub) With {.IsBackground = True}
+        h.Start()
+        Assert.True(h.Join(20000))
+        Dim lineas = Split(txt, vbCrLf).Where(Function(l) l.Trim <> "" And Not l.StartsWith(";")).
+                     Select(Function(l) Text.RegularExpressions.Regex.Replace(l.Trim, "\s+", " ")).ToArray
+        Assert.Equal({"LD i0.0", "AND m1.3", "OUT q0.1", "LD sm0.1", "SET q0.2", "MOV 100, v1", "MOV v1, v2",
+            "MOV SEGUNDOS, v5", "MOV 100000, v10", "MOV 2.5, v12", "MOV 5.0, v12", "BMOV v1, v20, 8", "TON tp1, 2.5", "TON tp2, v3",
+            "CALL L_5F", "JMP L_5D", "LD i0.1", "L_5D END", "L_5F LD i0.2", "RET"}, lineas)
+    End Sub
+#End If
+
 End Class
