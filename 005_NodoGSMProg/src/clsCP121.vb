@@ -103,7 +103,7 @@ Public Class clsDescompliaCP121
                 Tmp = "m,"
         End Select
 
-        If (BN(3) And &H100) = 0 Then   'bit8: data
+        If (BN(3) And &H4) = 0 Then   'bit2: stop (1 o 2), como lo escribe ClassPLC.clsCP121
             Tmp = Tmp & "1"
         Else
             Tmp = Tmp & "2"
