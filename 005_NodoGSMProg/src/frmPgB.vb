@@ -1,0 +1,3 @@
+Public Class frmPgB
+
+End Class
