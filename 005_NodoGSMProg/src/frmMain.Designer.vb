@@ -37,6 +37,7 @@ Partial Class frmMain
         Me.mnBuscarPLC = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnInfo = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnOperadoras = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnMonitor = New System.Windows.Forms.ToolStripMenuItem()
         Me.tabPrg = New System.Windows.Forms.TabControl()
         Me.lstMsg = New System.Windows.Forms.ListBox()
         Me.StatusStrip1 = New System.Windows.Forms.StatusStrip()
@@ -126,7 +127,7 @@ Partial Class frmMain
         '
         'mnPLC
         '
-        Me.mnPLC.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnPuerto, Me.mnBuscarPLC, Me.mnInfo, Me.mnOperadoras})
+        Me.mnPLC.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnPuerto, Me.mnBuscarPLC, Me.mnInfo, Me.mnOperadoras, Me.mnMonitor})
         Me.mnPLC.Name = "mnPLC"
         Me.mnPLC.Text = "P&LC"
         '
@@ -149,6 +150,11 @@ Partial Class frmMain
         '
         Me.mnOperadoras.Name = "mnOperadoras"
         Me.mnOperadoras.Text = "&Operadoras"
+        '
+        'mnMonitor
+        '
+        Me.mnMonitor.Name = "mnMonitor"
+        Me.mnMonitor.Text = "&Monitor..."
 '
         'tabPrg
         '
@@ -245,6 +251,7 @@ Partial Class frmMain
     Friend WithEvents mnBuscarPLC As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnInfo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnOperadoras As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnMonitor As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tabPrg As System.Windows.Forms.TabControl
     Friend WithEvents lstMsg As System.Windows.Forms.ListBox
     Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip

@@ -311,6 +311,11 @@ Public Class frmMain
         fOper.lbOper.Text = "País: " & Pais & vbCrLf & "Operadora: " & Oper
     End Sub
 
+    Private Sub mnMonitor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnMonitor.Click
+        Dim F As New frmMonitor
+        F.Show(Me)
+    End Sub
+
     Private Sub fOper_Aceptar(ByVal Pais As String, ByVal Oper As String) Handles fOper.Aceptar
         lbOperadora.Text = Pais & " - " & Oper
     End Sub
