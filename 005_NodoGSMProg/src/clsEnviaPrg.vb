@@ -13,10 +13,9 @@ Public Class clsEnviaPrg
             .ReadBufferSize = 16400
             .DataBits = 8
             .Parity = IO.Ports.Parity.Even
-            .DiscardNull = False
-            ' A threshold of 1 makes DataReceived fire on the first byte. This keeps the idle
-            ' counter reset while data flows.
-            .ReceivedBytesThreshold = 1
+            ' DiscardNull and ReceivedBytesThreshold keep their defaults, False and 1 (Mono's setters
+            ' throw NotImplementedException). A threshold of 1 makes DataReceived fire on the first
+            ' byte. This keeps the idle counter reset while data flows.
             .StopBits = IO.Ports.StopBits.Two
         End With
 
@@ -146,7 +145,6 @@ Public Class clsEnviaPrg
                 End Try
             End If
             .BaudRate = LC.Baudios
-            .DiscardNull = False
             .BreakState = False
             .Encoding = System.Text.Encoding.Default
             .Handshake = IO.Ports.Handshake.None
@@ -450,6 +448,15 @@ Public Class clsEnviaPrg
                 COM.ReadTimeout = 1000
                 Try
                     COM.Read(R, 0, COM.BytesToRead)
+                    ' Mono's SerialPort has no buffer of its own (ReadBufferSize is unused) and a pty
+                    ' holds 4095 bytes, so what did not fit is read as the port refills.
+                    Threading.Thread.Sleep(100)
+                    Do While COM.BytesToRead > 0
+                        i = R.Length
+                        ReDim Preserve R(i + COM.BytesToRead - 1)
+                        ReDim Preserve R(i + COM.Read(R, i, R.Length - i) - 1)
+                        Threading.Thread.Sleep(100)
+                    Loop
                 Catch ex As Exception
                     COM.Close()
                     GC.Collect()
