@@ -54,6 +54,7 @@ Public Class frmMain
         For Each T As KeyValuePair(Of Integer, List(Of String)) In Tabs
             NuevaPestaña("Tab " & T.Key.ToString, String.Join(vbCrLf, T.Value.ToArray), T.Key)
         Next
+        tabPrg.SelectedIndex = 0
         lbArchivo.Text = Arch
         Me.Text = "Nodo GSM Prog - " & Path.GetFileName(Arch)
         Return True
@@ -155,13 +156,13 @@ Public Class frmMain
                     tabPrg.SelectedIndex = t
                     Ed.Select(p, Txt.Length)
                     If Repl IsNot Nothing And Not Ed.ReadOnly Then
-                        Ed.SelectedText = Repl
+                        Ed.Text = S.Substring(0, p) & Repl & S.Substring(p + Txt.Length)
                         Ed.Select(p, Repl.Length)
                     End If
                     Ed.ScrollToCaret()
                     Return True
                 End If
-                p += If(Atras, -1, 1)
+                p += If(Atras, Txt.Length - 2, 1)
             Loop
         Next
         Return False
@@ -285,6 +286,8 @@ Public Class frmMain
 
     Private Sub mnBuscarPLC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnBuscarPLC.Click
         fBusca = New FormBuscaPLC
+        fBusca.cmdToROM.Visible = True  'el botón "a ROM" pasa al programa el ID y el descriptor hallados
+        fBusca.AutoSize = True          'Mono no escala el alto de las ventanas de herramientas
         fBusca.Show(Me)
     End Sub
 
