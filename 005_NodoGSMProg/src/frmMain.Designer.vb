@@ -38,6 +38,8 @@ Partial Class frmMain
         Me.mnInfo = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnOperadoras = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnMonitor = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnEnviarPrg = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnRecibirPrg = New System.Windows.Forms.ToolStripMenuItem()
         Me.tabPrg = New System.Windows.Forms.TabControl()
         Me.lstMsg = New System.Windows.Forms.ListBox()
         Me.StatusStrip1 = New System.Windows.Forms.StatusStrip()
@@ -127,7 +129,7 @@ Partial Class frmMain
         '
         'mnPLC
         '
-        Me.mnPLC.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnPuerto, Me.mnBuscarPLC, Me.mnInfo, Me.mnOperadoras, Me.mnMonitor})
+        Me.mnPLC.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnPuerto, Me.mnBuscarPLC, Me.mnInfo, Me.mnOperadoras, Me.mnMonitor, Me.mnEnviarPrg, Me.mnRecibirPrg})
         Me.mnPLC.Name = "mnPLC"
         Me.mnPLC.Text = "P&LC"
         '
@@ -155,6 +157,16 @@ Partial Class frmMain
         '
         Me.mnMonitor.Name = "mnMonitor"
         Me.mnMonitor.Text = "&Monitor..."
+        '
+        'mnEnviarPrg
+        '
+        Me.mnEnviarPrg.Name = "mnEnviarPrg"
+        Me.mnEnviarPrg.Text = "&Enviar programa..."
+        '
+        'mnRecibirPrg
+        '
+        Me.mnRecibirPrg.Name = "mnRecibirPrg"
+        Me.mnRecibirPrg.Text = "&Recibir programa..."
 '
         'tabPrg
         '
@@ -252,6 +264,8 @@ Partial Class frmMain
     Friend WithEvents mnInfo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnOperadoras As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnMonitor As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnEnviarPrg As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnRecibirPrg As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tabPrg As System.Windows.Forms.TabControl
     Friend WithEvents lstMsg As System.Windows.Forms.ListBox
     Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip

@@ -5,6 +5,7 @@ Public Class frmMain
     Public WithEvents Cmpl As New CompilaCPx.Compila
     Private WithEvents fBusca As FormBuscaPLC
     Private WithEvents fOper As FormOperLst
+    Private WithEvents EnviaPrg As New clsEnviaPrg
     Private DlgF As New DialogFind
     Private Secciones As String = ""    'el fuente hasta la línea [SECTION PROGRAM] inclusive
 
@@ -321,6 +322,46 @@ Public Class frmMain
 
     Private Sub fOper_Aceptar(ByVal Pais As String, ByVal Oper As String) Handles fOper.Aceptar
         lbOperadora.Text = Pais & " - " & Oper
+    End Sub
+
+    Private Sub mnEnviarPrg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnEnviarPrg.Click
+        Dim Dlg As New OpenFileDialog
+        Dlg.Title = "Enviar programa"
+        Dlg.Filter = "Imagen del nodo (*.bin)|*.bin|Todos los archivos (*.*)|*.*"
+        EnviaPrg.ArchivoEnviar = If(Dlg.ShowDialog(Me) = DialogResult.OK, Dlg.FileName, "")
+        PreparaEnviaPrg()
+        EnviaPrg.Enviar(Cmpl.TipoPLC)
+    End Sub
+
+    Private Sub mnRecibirPrg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnRecibirPrg.Click
+        PreparaEnviaPrg()
+        EnviaPrg.Recibir()
+    End Sub
+
+    ''' <summary>
+    ''' Puerto de la barra de estado y baudios de programación del descriptor cargado. Un tiempo de
+    ''' borrado de 512 da 20 ms de espera entre la cabecera y el programa.
+    ''' </summary>
+    Private Sub PreparaEnviaPrg()
+        EnviaPrg.PuertoSerie = lbPuerto.Text
+        EnviaPrg.Baudios = Cmpl.BaudiosProg
+        EnviaPrg.TiempoBorrado = 512
+        EnviaPrg.Parent = Me
+    End Sub
+
+    ' Los dos eventos llegan también desde un temporizador: se atienden en el hilo de la ventana.
+    Private Sub EnviaPrg_TransaccionConcluida(ByVal Msg As String, ByVal Sts As clsEnviaPrg.Modelo_situaciones) Handles EnviaPrg.TransaccionConcluida
+        BeginInvoke(Sub() MessageBox.Show(Me, Msg, "Programa del PLC", MessageBoxButtons.OK,
+                                          If(Sts = clsEnviaPrg.Modelo_situaciones.Exitoso, MessageBoxIcon.Information, MessageBoxIcon.Error)))
+    End Sub
+
+    Private Sub EnviaPrg_ProgRecibido(ByVal Recibido() As Byte) Handles EnviaPrg.ProgRecibido
+        BeginInvoke(Sub()
+                        Dim Dlg As New SaveFileDialog
+                        Dlg.Title = "Recibir programa: " & EnviaPrg.UltimoError
+                        Dlg.Filter = "Imagen del nodo (*.bin)|*.bin|Todos los archivos (*.*)|*.*"
+                        If Dlg.ShowDialog(Me) = DialogResult.OK Then File.WriteAllBytes(Dlg.FileName, Recibido)
+                    End Sub)
     End Sub
 #End Region
 End Class
