@@ -293,14 +293,14 @@ Partial Public Class ModBus1
     ''' </summary>
     Public Property Wr0x(ByVal Direccion As Integer) As Byte
         Get
-            Return MemWr4x.Peek.Valor
+            Return MemWr0x.Peek.Valor
         End Get
         Set(ByVal value As Byte)
             If Direccion < 1 Or Direccion > 9999 Then
                 Exit Property
             Else
                 Dim dato As Modelo_WrQueue0x
-                If MemWr4x.Count > 255 Then
+                If MemWr0x.Count > 255 Then
                     Exit Property
                 End If
                 dato.Direc = Direccion - 1

@@ -264,9 +264,11 @@ Partial Public Class ModBus1
             End If
             GL.Sts.EnviandoPaq = False
             GL.Sts.EsperandoRta = False
+            ' The state is freed before the events, so a request sent as soon as one arrives keeps its own.
+            Dim Estado As Modelo_Sts_Comunicacion = GL.Sts.COM : GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
             ' Any nonzero CRC result is a CRC error.
             If crcTx Then
-                If GL.Sts.COM = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
+                If Estado = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
                     RaiseEvent RtdoEscrit(False)
                 End If
                 RaiseEvent ErrorCRC(RxBytes.Length, RxBytes)
@@ -300,9 +302,8 @@ Partial Public Class ModBus1
 
                 End Try
                 _Ocupado = False
-                GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
             Else
-                Select Case GL.Sts.COM
+                Select Case Estado
                     Case Modelo_Sts_Comunicacion.EsperandoRtdoEsc
                         RaiseEvent EscrituraExitosa(AreasModBus.Indefinido)
                         RaiseEvent RtdoEscrit(True)
@@ -329,7 +330,6 @@ Partial Public Class ModBus1
                     Case Else
                         Beep()
                 End Select
-                GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
                 ' Balances the increment made on send.
                 ErRxCnt -= 1
                 _Ocupado = False
