@@ -12,7 +12,7 @@ Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         GL.frmMain = Me
         GL.NomProg = ""
-        GL.Operadoras = CargaOperadoras(Path.Combine(Application.StartupPath, "Operadoras.txt"))
+        GL.Operadoras = CargaOperadoras(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Operadoras.txt"))
         Dim P() As String = SerialPort.GetPortNames
         If P.Length > 0 Then lbPuerto.Text = P(0)
     End Sub
@@ -64,7 +64,7 @@ Public Class frmMain
     Private Function CargaFuente(ByVal Arch As String) As Boolean
         Dim Dsc As String = Cmpl.Nombre_del_modelo(Cmpl.DetectaModeloPLC(Arch)) & "_ROM_" & Cmpl.DetectaVersBIOS(Arch).Replace(".", "") & ".DSC"
         Dim ArchDsc As String = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(Arch)), Dsc)
-        If Not File.Exists(ArchDsc) Then ArchDsc = Path.Combine(Application.StartupPath, Dsc)
+        If Not File.Exists(ArchDsc) Then ArchDsc = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Dsc)
         If Not Cmpl.LoadDescriptor(ArchDsc) Then
             MessageBox.Show("No se pudo cargar el descriptor " & Dsc, "Abrir", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
@@ -293,7 +293,7 @@ Public Class frmMain
     End Sub
 
     Private Sub fBusca_ID_Modelo(ByVal ID As Byte, ByVal DefROM As String) Handles fBusca.ID_Modelo
-        If Cmpl.LoadDescriptor(Path.Combine(Application.StartupPath, DefROM)) Then
+        If Cmpl.LoadDescriptor(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, DefROM)) Then
             Cmpl.IdPLC = ID
             lbPLC.Text = "PLC ID " & ID.ToString & " - " & DefROM
         Else
