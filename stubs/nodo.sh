@@ -5,13 +5,15 @@
 #   export MONO_CONFIG=$(stubs/nodo.sh config)
 # start makes ./COM<N> in the working directory (and, as root, /dev/ttyUSB<N>) for the program's end
 # and prints `export MONO_CONFIG=<file>`: Mono's SerialPort can only open a pty with that config
-# (it sets DTR on open), so the program and the tests run with it; config only writes and prints it.
+# (it sets DTR on open; and a pty keeps no parity, so setting the line while Parity is not None fails:
+# the config skips setting line attributes, which a pty does not use), so the program and the tests
+# run with it; config only writes and prints it.
 set -u
 here=$(cd "$(dirname "$0")" && pwd)
 n=${3:-7}; [ "${1:-}" = stop ] && n=${2:-7}
 d=/tmp/nodo$n cfg=/tmp/nodo-mono.config
 config() {
-  sed -e '/<dllmap dll="MonoPosixHelper"/{i\	<dllmap dll="MonoPosixHelper" os="!windows"><dllentry dll="libc.so.6" name="set_signal" target="sched_yield"/></dllmap>' \
+  sed -e '/<dllmap dll="MonoPosixHelper"/{i\	<dllmap dll="MonoPosixHelper" os="!windows"><dllentry dll="libc.so.6" name="set_signal" target="sched_yield"/><dllentry dll="libc.so.6" name="set_attributes" target="getpid"/></dllmap>' \
       -e 's|target="[^"]*"|target="/usr/lib/libMonoPosixHelper.so"|}' /etc/mono/config >"$cfg"
 }
 stop() {

@@ -17,7 +17,8 @@ Module NodoGSM
         P.Open()
         Console.WriteLine("NodoGSM: ID " & ID & " en " & args(0))
         Do
-            Dim R As Byte() = Atiende(LeeTrama(P))
+            Dim F As Byte() = LeeTrama(P)
+            Dim R As Byte() = If(EsCabecera(F), Transfiere(P, F), Atiende(F))
             If R IsNot Nothing Then P.Write(R, 0, R.Length)
         Loop
     End Sub
