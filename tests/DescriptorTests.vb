@@ -88,8 +88,6 @@ Public Class DescriptorTests
         Assert.Equal(-1, New Descriptor().ModeloPLC_Cargado)
     End Sub
 
-#If IDA_Y_VUELTA Then
-    ' Necesita las referencias de Tests.vbproj a 004 y 005 (se activa con <DefineConstants>IDA_Y_VUELTA</DefineConstants>).
     ' Compila (004) escribe el .obj y clsDescompliaCP121 (005) lo lee con el mismo descriptor: las
     ' mismas instrucciones y operandos (las direcciones salen como área + número, las etiquetas como
     ' L_ + desplazamiento en hex y las SM de palabra con su nombre de FEQU).
@@ -127,6 +125,4 @@ Public Class DescriptorTests
             "MOV SEGUNDOS, v5", "MOV 100000, v10", "MOV 2.5, v12", "MOV 5.0, v12", "BMOV v1, v20, 8", "TON tp1, 2.5", "TON tp2, v3",
             "CALL L_5F", "JMP L_5D", "LD i0.1", "L_5D END", "L_5F LD i0.2", "RET"}, lineas)
     End Sub
-#End If
-
 End Class
