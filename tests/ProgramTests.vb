@@ -173,6 +173,7 @@ Public Class ProgramTests
         O.trvOp.SelectedNode = Nd
         Assert.Equal("País: Chile" & vbCrLf & "Operadora: Entel PCS", O.lbOper.Text)
         Assert.Equal("entel pcs", Nd.SelectedImageKey)
+        Assert.Equal(0, CType(O.imlOpers.Images(9), Drawing.Bitmap).GetPixel(8, 8).A) ' blank: transparent
         O.cmdAcept.PerformClick()
         Assert.Equal("Chile - Entel PCS", F.lbOperadora.Text)
         Assert.True(O.IsDisposed)
