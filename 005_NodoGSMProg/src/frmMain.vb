@@ -325,29 +325,33 @@ Public Class frmMain
     End Sub
 
     Private Sub mnEnviarPrg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnEnviarPrg.Click
+        If Not PreparaEnviaPrg() Then Exit Sub
         Dim Dlg As New OpenFileDialog
         Dlg.Title = "Enviar programa"
         Dlg.Filter = "Imagen del nodo (*.bin)|*.bin|Todos los archivos (*.*)|*.*"
         EnviaPrg.ArchivoEnviar = If(Dlg.ShowDialog(Me) = DialogResult.OK, Dlg.FileName, "")
-        PreparaEnviaPrg()
         EnviaPrg.Enviar(Cmpl.TipoPLC)
     End Sub
 
     Private Sub mnRecibirPrg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnRecibirPrg.Click
-        PreparaEnviaPrg()
-        EnviaPrg.Recibir()
+        If PreparaEnviaPrg() Then EnviaPrg.Recibir()
     End Sub
 
     ''' <summary>
     ''' Puerto de la barra de estado y baudios de programación del descriptor cargado. Un tiempo de
     ''' borrado de 512 da 20 ms de espera entre la cabecera y el programa.
     ''' </summary>
-    Private Sub PreparaEnviaPrg()
+    Private Function PreparaEnviaPrg() As Boolean
+        If Cmpl.BaudiosProg = 0 Then
+            MsgBox("Cargue antes el descriptor del PLC (abra un programa o busque el PLC)", MsgBoxStyle.Exclamation)
+            Return False
+        End If
         EnviaPrg.PuertoSerie = lbPuerto.Text
         EnviaPrg.Baudios = Cmpl.BaudiosProg
         EnviaPrg.TiempoBorrado = 512
         EnviaPrg.Parent = Me
-    End Sub
+        Return True
+    End Function
 
     ' Los dos eventos llegan también desde un temporizador: se atienden en el hilo de la ventana.
     Private Sub EnviaPrg_TransaccionConcluida(ByVal Msg As String, ByVal Sts As clsEnviaPrg.Modelo_situaciones) Handles EnviaPrg.TransaccionConcluida
