@@ -90,7 +90,7 @@ Public Class ModBusTests
         ' 0x1234 with bit 3 set and bit 4 cleared is 0x122C; 0x9ABC is -25924 as Int16.
         Assert.Equal(Ok, Rta(Function() MB.Wr4xBit(ID, 1, 3, True), 2))
         Assert.Equal(Ok, Rta(Function() MB.Wr4xBit(ID, 1, 4, False), 2))
-        Assert.Equal("4x 4652,22136,-25924", Rta(Function() MB.Leer(ID, 1, 3, ModBus1.AreasModBus.Area4x)))
+        Assert.Equal("4x 4652,22136,-25924", Rta(Function() MB.Leer(ID, 1, 3, ModBus1.AreasModBus.x3)))
         ' A broadcast (ID 0) is answered with the device's own ID, as FormBuscaPLC's search relies on.
         Assert.Equal("4x 22136", Rta(Function() MB.Leer(0, 2, 1, ModBus1.AreasModBus.x4)))
         Assert.Equal(ID, MB.IdEnRespuesta)

@@ -39,8 +39,6 @@ Partial Public Class ModBus1
         x1 = 2
         x3 = 3
         x4 = 4
-        ' Área de registros de retención (4xxxx), leída con la función 3.
-        Area4x = x3
         Wx0 = 5
         Wx4 = 6
         DeviceIdent = 43

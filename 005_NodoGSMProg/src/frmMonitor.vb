@@ -102,8 +102,14 @@ Public Class frmMonitor
             End Select
         Else
             If Mon.i >= Mon.Count Then Mon.i = 0
-            ' DWord y Flt ocupan dos registros, el primero con la palabra baja.
-            K = MB.Leer(Mon.IdPLC, Mon(Mon.i).Dir, If(Mon(Mon.i).Tipo >= clsMonitor.E_Tipo_a_leer.DWord, 2, 1), clsModBus.ModBus1.AreasModBus.x3)
+            ' Un Bit se lee como coil (el bit nBit del registro Dir); DWord y Flt ocupan dos
+            ' registros, el primero con la palabra baja.
+            Dim it As clsMonitor.S_ItemLeer = Mon(Mon.i)
+            If it.Tipo = clsMonitor.E_Tipo_a_leer.Bit Then
+                K = MB.Leer(Mon.IdPLC, (it.Dir - 1) * 16 + it.nBit + 1, 1, clsModBus.ModBus1.AreasModBus.x0)
+            Else
+                K = MB.Leer(Mon.IdPLC, it.Dir, If(it.Tipo >= clsMonitor.E_Tipo_a_leer.DWord, 2, 1), clsModBus.ModBus1.AreasModBus.x3)
+            End If
         End If
         Esperando = True
         If K <> clsModBus.ModBus1.Modelo_Estados_Lectura.Frame_Sent Then Fallo(If(K = 9, "puerto no disponible", K.ToString))
@@ -114,7 +120,7 @@ Public Class frmMonitor
     ''' </summary>
     Public Shared Function Valor(ByVal it As clsMonitor.S_ItemLeer, ByVal data() As Short) As String
         Select Case it.Tipo
-            Case clsMonitor.E_Tipo_a_leer.Bit : Return ((data(0) >> it.nBit) And 1).ToString
+            Case clsMonitor.E_Tipo_a_leer.Bit : Return (data(0) And 1).ToString
             Case clsMonitor.E_Tipo_a_leer.Word : Return data(0).ToString
         End Select
         Dim B(3) As Byte
@@ -166,6 +172,9 @@ Public Class frmMonitor
     End Sub
     Private Sub MB_Recibido4x(ByVal data() As Short, ByVal nRxBytes As Integer) Handles MB.Recibido4x
         AlUI(New Action(Of Short())(AddressOf Recibido), New Object() {data})
+    End Sub
+    Private Sub MB_Recibido0x(ByVal data() As Byte, ByVal nRxBytes As Integer) Handles MB.Recibido0x
+        AlUI(New Action(Of Short())(AddressOf Recibido), New Object() {New Short() {data(0)}})
     End Sub
     Private Sub MB_RtdoEscrit(ByVal Rtdo As Boolean) Handles MB.RtdoEscrit
         If Rtdo Then AlUI(New Action(AddressOf Escrito))

@@ -1,11 +1,10 @@
 ' Stand-in for the GSM node (the Modbus RTU slave the program talks to), for machines without the device.
 ' It serves the far end of a socat pty pair (see stubs/nodo.sh):
 '   mono NodoGSM.exe <puerto> [ID=1] [Modelo=GSM] [DefROM=1.00]
-' Every answer is computed from the request and from its own coil and register memory.
+' Every answer is computed from the request and from its own memory, where coil n is bit n Mod 16 of register n \ 16.
 Module NodoGSM
     Private ID As Byte = 1
     Private Modelo As String = "GSM", DefROM As String = "1.00"
-    Private Coils(65535) As Boolean
     Private Regs(65535) As UInt16
     Private ReadOnly CRC As New clsCRC16
 
@@ -57,10 +56,10 @@ Module NodoGSM
         Dim Rta As New List(Of Byte) From {Fn}
         Select Case Fn
             Case 1, 2
-                If Dir + Cant > Coils.Length Then Return Excepcion(Fn, 2)
+                If Dir + Cant > Regs.Length * 16 Then Return Excepcion(Fn, 2)
                 Dim Bytes((Cant + 7) \ 8 - 1) As Byte
                 For i As Integer = 0 To Cant - 1
-                    If Coils(Dir + i) Then Bytes(i \ 8) = Bytes(i \ 8) Or CByte(1 << (i Mod 8))
+                    If Coil(Dir + i) Then Bytes(i \ 8) = Bytes(i \ 8) Or CByte(1 << (i Mod 8))
                 Next
                 Rta.Add(CByte(Bytes.Length)) : Rta.AddRange(Bytes)
             Case 3, 4
@@ -70,15 +69,15 @@ Module NodoGSM
                     Rta.Add(CByte(Regs(Dir + i) >> 8)) : Rta.Add(CByte(Regs(Dir + i) And &HFF))
                 Next
             Case 5
-                Coils(Dir) = (F(4) = &HFF)
+                PonCoil(Dir, F(4) = &HFF)
                 Rta.AddRange(F.Skip(2).Take(4))
             Case 6
                 Regs(Dir) = CUShort(Cant)
                 Rta.AddRange(F.Skip(2).Take(4))
             Case &HF
-                If Dir + Cant > Coils.Length Then Return Excepcion(Fn, 2)
+                If Dir + Cant > Regs.Length * 16 Then Return Excepcion(Fn, 2)
                 For i As Integer = 0 To Cant - 1
-                    Coils(Dir + i) = (F(7 + i \ 8) >> (i Mod 8) And 1) = 1
+                    PonCoil(Dir + i, (F(7 + i \ 8) >> (i Mod 8) And 1) = 1)
                 Next
                 Rta.AddRange(F.Skip(2).Take(4))
             Case &H10
@@ -115,6 +114,15 @@ Module NodoGSM
     Private Function Excepcion(Fn As Byte, Codigo As Byte) As List(Of Byte)
         Return New List(Of Byte) From {CByte(Fn Or &H80), Codigo}
     End Function
+
+    Private Function Coil(n As Integer) As Boolean
+        Return (Regs(n \ 16) >> (n Mod 16) And 1) = 1
+    End Function
+
+    Private Sub PonCoil(n As Integer, v As Boolean)
+        Dim m As Integer = 1 << (n Mod 16)
+        Regs(n \ 16) = CUShort(If(v, Regs(n \ 16) Or m, Regs(n \ 16) And Not m And &HFFFF))
+    End Sub
 
     ' Big-endian 16-bit word at F(i).
     Private Function W(F As Byte(), i As Integer) As Integer
