@@ -148,7 +148,7 @@ Partial Public Class ModBus1
             Catch ex As Exception
 
             End Try
-            If Rx.Count < 1 Then Exit Sub
+            If Rx.Count < 1 Then _Ocupado = False : Exit Sub
             Dim RxBytes(Rx.Count - 1) As Byte
             For ct As Integer = 0 To Rx.Count - 1
                 RxBytes(ct) = Rx(ct)
@@ -268,11 +268,6 @@ Partial Public Class ModBus1
             Dim Estado As Modelo_Sts_Comunicacion = GL.Sts.COM : GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
             ' Any nonzero CRC result is a CRC error.
             If crcTx Then
-                If Estado = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
-                    RaiseEvent RtdoEscrit(False)
-                End If
-                RaiseEvent ErrorCRC(RxBytes.Length, RxBytes)
-
                 If COM.IsOpen Then
                     Dim BR As Integer
                     Dim BT As Double
@@ -301,6 +296,11 @@ Partial Public Class ModBus1
                 Catch ex As Exception
 
                 End Try
+                ' Raised after the discards, which would otherwise drop the reply to a request sent from the event.
+                If Estado = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
+                    RaiseEvent RtdoEscrit(False)
+                End If
+                RaiseEvent ErrorCRC(RxBytes.Length, RxBytes)
                 _Ocupado = False
             Else
                 Select Case Estado

@@ -110,11 +110,17 @@ Partial Public Class ModBus1
         ' A frame has ended, so the reply timeout no longer applies.
         tmrEspera.Stop()
         If LC.IsDisposed Then Exit Sub
-        ProcesarRx()
+        ' DataReceived and ProcesarRx take turns on Rx; a restart of tmrByte by a byte read
+        ' meanwhile is void, since ProcesarRx drains what is left.
+        SyncLock Rx
+            tmrByte.Stop()
+            ProcesarRx()
+        End SyncLock
     End Sub
 
     Private Sub COM_DataReceived(sender As Object, e As SerialDataReceivedEventArgs) Handles COM.DataReceived
         If LC.IsDisposed Then Exit Sub
+        SyncLock Rx
         If _Ocupado Then Exit Sub
         ' Bytes arriving with no request pending are discarded so they are not prepended to the
         ' next reply.
@@ -144,6 +150,7 @@ Partial Public Class ModBus1
                 End Try
             End Try
         End If
+        End SyncLock
     End Sub
 
     Private Sub COM_ErrorReceived(sender As Object, e As SerialErrorReceivedEventArgs) Handles COM.ErrorReceived
