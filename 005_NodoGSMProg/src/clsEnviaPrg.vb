@@ -603,16 +603,17 @@ Public Class clsEnviaPrg
                         Tmr.Stop()
                         TmrDmr.Stop()
                         LC.CmdTmr = E_CMD_timer.Nada
+                        ' It frees the state and closes the port before its events, so an operation
+                        ' started from them keeps its own.
                         GetDatosRecibidos()
                     Else
+                        LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Libre
+                        Try
+                            COM.Close()
+                        Catch ex
+                        End Try
                         RaiseEvent TransaccionConcluida("No hay respuesta", Modelo_situaciones.SinRta)
                     End If
-                    LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Libre
-
-                    Try
-                        COM.Close()
-                    Catch ex
-                    End Try
                 End If
             End If
         End SyncLock
