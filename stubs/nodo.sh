@@ -19,6 +19,8 @@ config() {
 stop() {
   [ -d "$d" ] || return 0
   kill $(cat "$d"/*.pid) 2>/dev/null
+  # socat removes its links when it ends: wait for it, or it may remove those of the next start.
+  for p in $(cat "$d"/*.pid); do for _ in $(seq 50); do grep -qs '^State:.[^Z]' /proc/$p/status || break; sleep 0.05; done; done
   rm -f "$(cat "$d/dir")/COM$n"; [ -L /dev/ttyUSB$n ] && rm -f /dev/ttyUSB$n
   rm -rf "$d"
 }
