@@ -9,7 +9,7 @@ Partial Public Class ModBus1
         Dim Valor As Byte
     End Structure
 
-    Private Function BuscaEco(ByVal R() As Byte, _
+    Public Shared Function BuscaEco(ByVal R() As Byte, _
                               ByVal Eco() As Byte, _
                               ByVal Start As Integer _
                               ) As Integer

@@ -493,7 +493,7 @@ Public Class clsEnviaPrg
                     ' starts 15 bytes later. For example, 100 bytes with ec = 0 give 85 bytes
                     ' copied from index 15. If there is no echo, the whole buffer is kept.
                     Resp = {&H1, &H4, &H0, &H20, &H17}
-                    ec = BuscaEco(R, Resp, 0)
+                    ec = clsModBus.ModBus1.BuscaEco(R, Resp, 0)
                     If ec = -1 Then
 
                         LC.RecibidoBin = New Byte(R.Length - 1) {}
@@ -518,35 +518,6 @@ Public Class clsEnviaPrg
                 LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Libre
         End Select
     End Sub
-
-    Private Function BuscaEco(ByVal R() As Byte, _
-                              ByVal Eco() As Byte, _
-                              ByVal Start As Integer _
-                              ) As Integer
-        'busca el array Eco dentro el array R a partir del byte numero Start
-        ' retorna -1 si no lo encuentra sino el número del byte donde comienza.
-        Dim Cnt, i As Integer
-        Dim Encontre As Boolean
-
-        Cnt = R.Length - Eco.Length
-        If Cnt < 0 Then Return -1
-
-        For i = Start To Cnt Step 1
-            Encontre = True
-
-            For j As Integer = 0 To Eco.Length - 1
-                If R(i + j) <> Eco(j) Then
-                    Encontre = False
-                    Exit For
-                End If
-            Next j
-
-            If Encontre Then Exit For
-
-        Next i
-        If Encontre Then Return i
-        Return -1
-    End Function
 
     ''' <summary>
     ''' This runs on a secondary thread. Only states that wait for data reset the idle counter. In
