@@ -9,4 +9,4 @@ cd 005_NodoGSMProg/src/bin/Debug/net48
 eval "$("$root/stubs/nodo.sh" start "${1:-1}" 7 "${@:2}")" || exit 1
 trap '"$root/stubs/nodo.sh" stop 7' EXIT
 export MONO_IOMAP=all
-if [ -n "${DISPLAY:-}" ]; then mono NodoGSMProg.exe; else xvfb-run -a -s "-screen 0 1280x900x24" mono NodoGSMProg.exe; fi
+if [ -n "${DISPLAY:-}" ]; then mono NodoGSMProg.exe; else xvfb-run -a -s "-screen 0 1280x900x24 -noreset" mono NodoGSMProg.exe; fi

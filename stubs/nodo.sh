@@ -36,8 +36,8 @@ start)
   [ -f "$exe" ] || dotnet build "$here/NodoGSM/NodoGSM.vbproj" -nologo -v q >&2
   MONO_CONFIG=$cfg mono "$exe" "$d/nodo" "${2:-1}" "${@:4}" </dev/null >"$d/log" 2>&1 &
   echo $! >"$d/nodo.pid"
-  for _ in $(seq 100); do grep -q NodoGSM: "$d/log" && break; sleep 0.1; done
-  grep -q NodoGSM: "$d/log" || { cat "$d/log" >&2; stop; exit 1; }
+  for _ in $(seq 100); do grep -qs NodoGSM: "$d/log" && break; sleep 0.1; done
+  grep -qs NodoGSM: "$d/log" || { cat "$d/log" >&2; stop; exit 1; }
   echo "export MONO_CONFIG=$cfg" ;;
 stop) stop ;;
 config) config; echo "$cfg" ;;

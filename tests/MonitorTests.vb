@@ -132,7 +132,7 @@ Public Class MonitorTests
             Assert.Equal(4, Cuenta(20))
         Finally
             If f IsNot Nothing Then f.Close()
-            Fin = True : Atiende.Join(1000)
+            Fin = True : If Atiende.IsAlive Then Atiende.Join(1000)
             Socat.Kill() : P.Dispose()
         End Try
     End Sub
