@@ -145,11 +145,11 @@ Public Class ModBusTests
     <Fact>
     Public Sub Respuesta_con_CRC_erroneo_y_con_eco()
         Dim Lejos = "/tmp/nodo-test-lejos"
-        File.Delete("COM48") : File.Delete(Lejos)
-        Dim socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM48 pty,raw,echo=0,link=" & Lejos) With {.UseShellExecute = False})
+        File.Delete("COM49") : File.Delete(Lejos)
+        Dim socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM49 pty,raw,echo=0,link=" & Lejos) With {.UseShellExecute = False})
         Try
-            Do Until File.Exists("COM48") And File.Exists(Lejos) : Threading.Thread.Sleep(20) : Loop
-            MB.Puerto = 48 : MB.Baudios = 1200 ' a longer reply timeout (800 ms) for this slower device
+            Do Until File.Exists("COM49") And File.Exists(Lejos) : Threading.Thread.Sleep(20) : Loop
+            MB.Puerto = 49 : MB.Baudios = 1200 ' a longer reply timeout (800 ms) for this slower device
             Using Dev As New Ports.SerialPort(Lejos) With {.ReadTimeout = 2000}
                 Dev.Open()
                 Dim Responde = Function(eco As Boolean, dañar As Boolean) As Func(Of ModBus1.Modelo_Estados_Lectura)
@@ -171,7 +171,7 @@ Public Class ModBusTests
                 Assert.Equal("4x 4660", Rta(Responde(True, False)))
             End Using
         Finally
-            socat.Kill() : File.Delete("COM48") : File.Delete(Lejos)
+            socat.Kill() : File.Delete("COM49") : File.Delete(Lejos)
         End Try
     End Sub
 End Class

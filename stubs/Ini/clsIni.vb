@@ -1,5 +1,5 @@
-' Stand-in for clsIni of the maker's GAKLib library (GAKLib.GAKLibCLS.clsIni), which can't be had.
-' A small INI reader with the members the compiler calls: New, IniFile and GetIni.
+' Stand-in for clsIni, the maker's INI reader (namespace GAKLib.GAKLibCLS, which Compila imports), which
+' can't be had. A small INI reader with the members the compiler calls: New, IniFile and GetIni.
 Namespace Global.GAKLib.GAKLibCLS
 
     Public Class clsIni
