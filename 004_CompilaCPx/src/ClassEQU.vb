@@ -139,6 +139,18 @@ Namespace Global.ClassEQU
             Return Nothing
         End Function
 
+        ''' <summary>
+        ''' Dirección de la palabra del EQU en la memoria plana (áreas V, M, I, Q, AI, AQ, SM, TP, CT una tras
+        ''' otra); Largos son los tamaños de esas áreas en ese orden.
+        ''' </summary>
+        Public Shared Function DirPlana(ByVal EQ As Modelo_EQU, ByVal ParamArray Largos() As Integer) As Integer
+            Dim D As Integer = EQ.Direc
+            For k As Integer = 0 To EQ.Area - Area_de_EQU.V - 1
+                D += Largos(k)
+            Next
+            Return D
+        End Function
+
     End Class
 
 End Namespace

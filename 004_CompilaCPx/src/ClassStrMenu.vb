@@ -99,16 +99,7 @@ Namespace Global.ClassStrMenu
         ''' Dirección del EQU en la memoria plana; en un bit, (dirección &lt;&lt; 4) + bit.
         ''' </summary>
         Private Function DirPlana(ByVal EQ As ClassEQU.ClassEQU.Modelo_EQU) As Integer
-            Dim Ofs() As Integer = {LargoV, LargoM, LargoI, LargoQ, LargoAI, LargoAQ, LargoSM, LargoTP, LargoCT}
-            Dim Areas() As ClassEQU.ClassEQU.Area_de_EQU = {ClassEQU.ClassEQU.Area_de_EQU.V, ClassEQU.ClassEQU.Area_de_EQU.M,
-                ClassEQU.ClassEQU.Area_de_EQU.I, ClassEQU.ClassEQU.Area_de_EQU.Q, ClassEQU.ClassEQU.Area_de_EQU.AI,
-                ClassEQU.ClassEQU.Area_de_EQU.AQ, ClassEQU.ClassEQU.Area_de_EQU.SM, ClassEQU.ClassEQU.Area_de_EQU.TP,
-                ClassEQU.ClassEQU.Area_de_EQU.CT}
-            Dim D As Integer = EQ.Direc
-            For k As Integer = 0 To Areas.Length - 1
-                If Areas(k) = EQ.Area Then Exit For
-                D = D + Ofs(k)
-            Next
+            Dim D As Integer = ClassEQU.ClassEQU.DirPlana(EQ, LargoV, LargoM, LargoI, LargoQ, LargoAI, LargoAQ, LargoSM, LargoTP, LargoCT)
             If EQ.IsBool Then D = (D << 4) + EQ.nBit
             Return D
         End Function

@@ -242,13 +242,8 @@ Public Class frmMain
     ''' </summary>
     Public Function DirModbus(ByVal EQ As ClassEQU.ClassEQU.Modelo_EQU) As String
         Dim A As CompilaCPx.Compila.s_AreasSize = Cmpl.TamañoAreas
-        Dim Tam() As Integer = {A.AreaV, A.AreaM, A.AreaI, A.AreaQ, A.AreaAI, A.AreaAQ, A.AreaSM, A.AreaTP, A.AreaCT}
-        Dim n As Integer = EQ.Area - ClassEQU.ClassEQU.Area_de_EQU.V
-        If n < 0 Or n > 8 Then Return ""
-        Dim D As Integer = EQ.Direc + 1
-        For i As Integer = 0 To n - 1
-            D += Tam(i)
-        Next
+        If EQ.Area < ClassEQU.ClassEQU.Area_de_EQU.V Then Return ""
+        Dim D As Integer = ClassEQU.ClassEQU.DirPlana(EQ, A.AreaV, A.AreaM, A.AreaI, A.AreaQ, A.AreaAI, A.AreaAQ, A.AreaSM, A.AreaTP, A.AreaCT) + 1
         Return D.ToString & If(EQ.IsBool, "." & EQ.nBit.ToString, "")
     End Function
 
