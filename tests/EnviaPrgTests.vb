@@ -9,26 +9,17 @@ Imports Nodo_GSM_Prog
 Public Class EnviaPrgNodo
     Implements IDisposable
     Public Const N As Integer = 48
-    Public ReadOnly Script As String, Main As New frmMain
+    Public ReadOnly Main As New frmMain
 
     Public Sub New()
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(d.FullName, "stubs/nodo.sh")) : d = d.Parent : Loop
-        Script = Path.Combine(d.FullName, "stubs/nodo.sh")
-        Bash(Script & " start 1 " & N)
+        NodoFixture.Bash(NodoFixture.Script & " start 1 " & N)
         GL.frmMain = Main
-        Assert.True(Main.Cmpl.LoadDescriptor(Path.Combine(d.FullName, "005_NodoGSMProg/src/GSM_ROM_100.DSC")))
-    End Sub
-
-    Private Sub Bash(cmd As String)
-        Dim p = Process.Start(New ProcessStartInfo("bash", "-c """ & cmd & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-        p.StandardOutput.ReadToEnd() : p.WaitForExit()
+        Assert.True(Main.Cmpl.LoadDescriptor(Path.Combine(NodoFixture.Raiz, "005_NodoGSMProg/src/GSM_ROM_100.DSC")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Main.Dispose()
-        Bash(Script & " stop " & N)
+        NodoFixture.Bash(NodoFixture.Script & " stop " & N)
     End Sub
 End Class
 

@@ -9,15 +9,14 @@ Imports ModBusCom
 Public Class NodoFixture
     Implements IDisposable
     Public Const ID As Byte = 3, N As Integer = 47
-    Public ReadOnly Script As String
+    ' The repository's root (the tests run from tests/bin/Debug/net48) and the stand-in's script.
+    Public Shared ReadOnly Raiz As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
+    Public Shared ReadOnly Script As String = Path.Combine(Raiz, "stubs/nodo.sh")
 
     Public Sub New()
         If Environment.GetEnvironmentVariable("MONO_CONFIG") Is Nothing Then
             Throw New InvalidOperationException("Ejecutar con MONO_CONFIG=$(stubs/nodo.sh config)")
         End If
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(d.FullName, "stubs/nodo.sh")) : d = d.Parent : Loop
-        Script = Path.Combine(d.FullName, "stubs/nodo.sh")
         Bash(Script & " start " & ID & " " & N)
     End Sub
 

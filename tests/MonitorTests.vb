@@ -5,11 +5,8 @@ Imports Nodo_GSM_Prog
 ' par pty, o contra un nodo que la prueba misma atiende. El extremo del programa es ./COM<n> en el
 ' directorio de trabajo; abrirlo con DTR pide MONO_CONFIG (lo pone test.sh con nodo.sh).
 Public Class MonitorTests
-    Private Shared ReadOnly Raiz As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
-
     Private Shared Sub Nodo(Args As String)
-        Dim p = Process.Start(New ProcessStartInfo("bash", Raiz & "/stubs/nodo.sh " & Args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        p.StandardOutput.ReadToEnd() : p.WaitForExit()
+        NodoFixture.Bash(NodoFixture.Script & " " & Args)
     End Sub
 
     Private Shared Function Esperar(c As Func(Of Boolean), Optional ms As Integer = 10000) As Boolean
