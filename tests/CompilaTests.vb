@@ -118,7 +118,7 @@ Public Class CompilaTests
         Dim b() As Byte = File.ReadAllBytes(Path.ChangeExtension(prg, ".obj"))
         Assert.Equal(16 + 143 + 78 + 20, b.Length)
         Assert.Equal(New ModBusCom.clsCRC16().CRC16(b, CUShort(b.Length), 2), CUShort(U16(b, 0)))
-        Assert.Equal({1, 2, 19200, 10, 20, b.Length, 98}, {b(2), b(3), U16(b, 4), b(6), b(7), U16(b, 8), U16(b, 12)})
+        Assert.Equal({1, 2, 19200, 10, 20, b.Length, 98, 100}, {b(2), b(3), U16(b, 4), b(6), b(7), U16(b, 8), U16(b, 12), U16(b, 14)})  ' compiler 1.0
         Dim d As Integer = U16(b, 10)
         Assert.Equal(Today, New Date(1980 + (d >> 9), (d >> 5) And 15, d And 31))
         Assert.Equal(New Byte() {1, 1, 0, &H14}, b.Skip(16).Take(4).ToArray)                ' LD MARCHA: i0.0 as bit address
