@@ -89,7 +89,7 @@ Public Class ModBusTests
         ' 0x1234 with bit 3 set and bit 4 cleared is 0x122C; 0x9ABC is -25924 as Int16.
         Assert.Equal(Ok, Rta(Function() MB.Wr4xBit(ID, 1, 3, True), 2))
         Assert.Equal(Ok, Rta(Function() MB.Wr4xBit(ID, 1, 4, False), 2))
-        Assert.Equal("4x 4652,22136,-25924", Rta(Function() MB.Leer(ID, 1, 3, ModBus1.AreasModBus.x3)))
+        Assert.Equal("4x 4652,22136,-25924", Rta(Function() MB.Leer(ID, 1, 3, ModBus1.AreasModBus.x4)))
         ' A broadcast (ID 0) is answered with the device's own ID, as FormBuscaPLC's search relies on.
         Assert.Equal("4x 22136", Rta(Function() MB.Leer(0, 2, 1, ModBus1.AreasModBus.x4)))
         Assert.Equal(ID, MB.IdEnRespuesta)
@@ -133,9 +133,12 @@ Public Class ModBusTests
         Assert.Equal("Error SinRta", Rta(Function()
                                              Dim r = MB.Leer(ID + 1, 1, 1, ModBus1.AreasModBus.x3)
                                              Assert.Equal(ModBus1.Modelo_Estados_Lectura.Ocupado, MB.Wr4x(ID, 1, 1))
+                                             Assert.Equal(ModBus1.Modelo_Estados_Lectura.Ocupado, MB.Wr0xCoils(ID, 1, CByte(1)))
                                              Return r
                                          End Function))
         Assert.InRange(t.ElapsedMilliseconds, 90, 2000)
+        ' A port that takes no setting (no baud rate) leaves it free for the next request.
+        MB.Baudios = 0 : Assert.Equal(9, CInt(MB.UsrCmd(ID, 3, {0, 0, 0, 1}))) : MB.Baudios = 9600
         Assert.StartsWith("4x ", Rta(Function() MB.Leer(ID, 2, 1, ModBus1.AreasModBus.x3)))
     End Sub
 
@@ -153,10 +156,11 @@ Public Class ModBusTests
                 Dev.Open()
                 Dim Responde = Function(eco As Boolean, dañar As Boolean) As Func(Of ModBus1.Modelo_Estados_Lectura)
                                    Return Function()
-                                              Dim r = MB.Leer(ID, 1, 1, ModBus1.AreasModBus.x3)
+                                              Dim r = MB.Leer(ID, 1, 1, ModBus1.AreasModBus.x4)
                                               If r <> ModBus1.Modelo_Estados_Lectura.Frame_Sent Then Return r
                                               Dim Q(7) As Byte, n As Integer, P As New List(Of Byte)
                                               Do While n < 8 : n += Dev.Read(Q, n, 8 - n) : Loop
+                                              Assert.Equal(3, Q(1)) ' holding registers (4x): function 3
                                               If eco Then P.AddRange(Q)
                                               Dim R2 As Byte() = {ID, 3, 2, &H12, &H34, 0, 0}
                                               Dim c = New clsCRC16().CRC16(R2, 5, 0)

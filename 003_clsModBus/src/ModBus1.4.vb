@@ -49,6 +49,7 @@ Partial Public Class ModBus1
         Dim crc16Union As Modelo_Union
 
         crc16Union.uShrt0 = crc16.CRC16(PQ, PQ.Length - 2, 0)
+        GL.Sts.UltimoTxCRC = crc16Union.uShrt0
         ' Byte1 goes first and Byte0 last. ProcesarRx relies on this order when it compares the
         ' buffer's last two bytes with UltimoTxCRC.
         PQ(PQ.Length - 2) = crc16Union.Byte1
@@ -317,6 +318,10 @@ Partial Public Class ModBus1
 
     'Function de escritura que permite colocar un coi o discoi en un solo byte
     Public Function Wr0xCoils(ByVal ID As Byte, ByVal Direc As UInt16, ByVal Dato As Byte) As Modelo_Estados_Lectura
+        If GL.Sts.EnviandoPaq Or GL.Sts.EsperandoRta Then
+            Return Modelo_Estados_Lectura.Ocupado
+        End If
+
         ' An out-of-range address returns 0, which has no member in Modelo_Estados_Lectura.
         If Direc < 1 Or Direc > 9999 Then
             Exit Function
@@ -378,6 +383,10 @@ Partial Public Class ModBus1
     ''' coils.
     ''' </summary>
     Public Function Wr0xCoils(ByVal ID As Byte, ByVal Direc As UInt16, ByVal Dato() As Byte) As Modelo_Estados_Lectura
+        If GL.Sts.EnviandoPaq Or GL.Sts.EsperandoRta Then
+            Return Modelo_Estados_Lectura.Ocupado
+        End If
+
         If Direc < 1 Or Direc > 9999 Then
             Exit Function
         End If

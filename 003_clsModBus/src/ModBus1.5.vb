@@ -2,7 +2,7 @@ Partial Public Class ModBus1
 
     ''' <summary>
     ''' The port is opened and configured only if it is closed, which is why callers close it when
-    ''' NuevaCfg is set. A failure to open clears the busy flags.
+    ''' NuevaCfg is set. A failure to configure or open the port clears the busy flags.
     ''' </summary>
     Private Function CfgCom() As Boolean
         Try
@@ -30,6 +30,9 @@ Partial Public Class ModBus1
             End If
             Return True
         Catch ex As Exception
+            GL.Sts.EnviandoPaq = False
+            GL.Sts.EsperandoRta = False
+            GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
             Return False
         End Try
     End Function
@@ -67,9 +70,9 @@ Partial Public Class ModBus1
             Case AreasModBus.x1
                 P(1) = &H2
             Case AreasModBus.x3
-                P(1) = &H3
-            Case AreasModBus.x4
                 P(1) = &H4
+            Case AreasModBus.x4
+                P(1) = &H3
             Case AreasModBus.Wx0
                 P(1) = &H5
             Case AreasModBus.Wx4
@@ -216,9 +219,9 @@ Partial Public Class ModBus1
                                 If GL.Sts.UltimoTxLen = RxBytes.Length Then
                                     GL.Sts.EnviandoPaq = False
                                     GL.Sts.EsperandoRta = False
-                                    GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
+                                    Dim EstadoPrevio As Modelo_Sts_Comunicacion = GL.Sts.COM : GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
                                     RaiseEvent ErrorComunicacion(RxBytes.Length, RxBytes, Enu_Causa_Error.SinRta)
-                                    If GL.Sts.COM = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
+                                    If EstadoPrevio = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
                                         RaiseEvent RtdoEscrit(False)
                                     End If
                                     Try
@@ -243,9 +246,9 @@ Partial Public Class ModBus1
                     If (RxBytes.Length - idxEco - &H8) < 6 Then
                         GL.Sts.EnviandoPaq = False
                         GL.Sts.EsperandoRta = False
-                        GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
+                        Dim EstadoPrevio As Modelo_Sts_Comunicacion = GL.Sts.COM : GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
                         RaiseEvent ErrorComunicacion(RxBytes.Length, RxBytes, Enu_Causa_Error.PocosBytes)
-                        If GL.Sts.COM = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
+                        If EstadoPrevio = Modelo_Sts_Comunicacion.EsperandoRtdoEsc Then
                             RaiseEvent RtdoEscrit(False)
                         End If
                         Try

@@ -148,6 +148,11 @@ Partial Public Class ModBus1
                 Catch ex2 As Exception
 
                 End Try
+                ' The request ends here with a UART error, as the reply timeout no longer runs.
+                GL.Sts.EnviandoPaq = False
+                GL.Sts.EsperandoRta = False
+                GL.Sts.COM = Modelo_Sts_Comunicacion.Libre
+                RaiseEvent ErrorComunicacion(Rx.Count, Rx.ToArray, Enu_Causa_Error.UART)
             End Try
         End If
         End SyncLock

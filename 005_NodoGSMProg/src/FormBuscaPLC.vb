@@ -134,7 +134,7 @@ Public Class FormBuscaPLC
                     Dim K As ModBus1.Modelo_Estados_Lectura
                     ' Any valid answer to this one-register read of 9001 in area 4x counts as
                     ' finding a device.
-                    K = .Leer(ID, 9001, 1, clsModBus.ModBus1.AreasModBus.x3)
+                    K = .Leer(ID, 9001, 1, clsModBus.ModBus1.AreasModBus.x4)
                     Debug.Print(K)
                 End With
             Case E_Etapa.Identificando

@@ -108,7 +108,7 @@ Public Class frmMonitor
             If it.Tipo = clsMonitor.E_Tipo_a_leer.Bit Then
                 K = MB.Leer(Mon.IdPLC, (it.Dir - 1) * 16 + it.nBit + 1, 1, clsModBus.ModBus1.AreasModBus.x0)
             Else
-                K = MB.Leer(Mon.IdPLC, it.Dir, If(it.Tipo >= clsMonitor.E_Tipo_a_leer.DWord, 2, 1), clsModBus.ModBus1.AreasModBus.x3)
+                K = MB.Leer(Mon.IdPLC, it.Dir, If(it.Tipo >= clsMonitor.E_Tipo_a_leer.DWord, 2, 1), clsModBus.ModBus1.AreasModBus.x4)
             End If
         End If
         Esperando = True
