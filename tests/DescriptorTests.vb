@@ -97,7 +97,7 @@ Public Class DescriptorTests
         Directory.CreateDirectory(dir)
         Dim prog() As String = {"LD i0.0", "AND m1.3", "OUT q0.1", "LD PULSO_1S", "SET q0.2", "MOV 100, v1",
             "MOV v1, v2", "MOV SEGUNDOS, v5", "MOV 100000, TOTAL", "MOV 2.5, NIVEL", "MOV 5, NIVEL", "BMOV v1, v20, 8",
-            "TON tp1, 2.5", "TON tp2, v3", "CALL SUB1", "JMP FIN", "LD i0.1", "FIN END", "SUB1 LD i0.2", "RET"}
+            "TON tp1, 2.5", "TON tp2, v3", "CALL SUB1", "JMP FIN", "FIN2 LD i0.1", "JMP FIN2", "FIN END", "SUB1 LD i0.2", "RET"}
         Dim fte As New List(Of String) From {"[DESCRIPTION]", "CPU=CP121", "ID=1", "ROM=100", "[SECTION EQU]",
             "TOTAL EQU v10¨lng", "NIVEL EQU v12¨sng", "[SECTION PROGRAM]"}
         For i As Integer = 0 To prog.Length - 1
@@ -123,6 +123,6 @@ Public Class DescriptorTests
                      Select(Function(l) Text.RegularExpressions.Regex.Replace(l.Trim, "\s+", " ")).ToArray
         Assert.Equal({"LD i0.0", "AND m1.3", "OUT q0.1", "LD sm0.1", "SET q0.2", "MOV 100, v1", "MOV v1, v2",
             "MOV SEGUNDOS, v5", "MOV 100000, v10", "MOV 2.5, v12", "MOV 5.0, v12", "BMOV v1, v20, 8", "TON tp1, 2.5", "TON tp2, v3",
-            "CALL L_5F", "JMP L_5D", "LD i0.1", "L_5D END", "L_5F LD i0.2", "RET"}, lineas)
+            "CALL L_63", "JMP L_61", "L_59 LD i0.1", "JMP L_59", "L_61 END", "L_63 LD i0.2", "RET"}, lineas)
     End Sub
 End Class

@@ -74,7 +74,47 @@ Public Class EnviaPrgTests
 
     <Fact>
     Sub ElNodoRechazaUnaImagenMasLarga()
+        EP.TiempoBorrado = 0 ' the property's default: no erase wait
         Assert.Equal("ErrEnvio: El programa es demasiado largo", Envia(New Byte(Tam) {}))
+    End Sub
+
+    ' The test plays a node on its own pty pair (COM50): socat's second address answers. Returns
+    ' what the transfer reported, and ends the node.
+    Private Function ConDispositivo(Direccion As String, Transferencia As Func(Of String)) As String
+        File.Delete("COM50")
+        Dim P = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM50 " & Direccion) With {.UseShellExecute = False})
+        Try
+            Do Until File.Exists("COM50") : Threading.Thread.Sleep(20) : Loop
+            EP.PuertoSerie = "COM50"
+            Return Transferencia()
+        Finally
+            If Not P.HasExited Then P.Kill()
+            File.Delete("COM50")
+        End Try
+    End Function
+
+    <Fact>
+    Sub UnEnvioSinRespuestaNoCierraElPuertoDelSiguiente()
+        ' The close command of a send waits 4096 bytes at 19200 baud plus 0.5 s: 2.6 s, after the
+        ' 2 s that end the wait for an answer.
+        EP.Baudios = 19200
+        Assert.Equal("SinRta: No hay respuesta", ConDispositivo("""SYSTEM:cat >/dev/null""", Function() ' reads all, answers nothing
+                                                                                    Envia(New Byte(Tam - 1) {})
+                                                                                    Return Envia(New Byte(Tam - 1) {})
+                                                                                End Function))
+        EP.PuertoSerie = "COM" & EnviaPrgNodo.N
+        Assert.Equal(Tam, Recibe().Length)
+    End Sub
+
+    <Fact>
+    Sub UnaRespuestaCortaSinCRC()
+        Assert.Equal("ErrorCom: Recibido no da CRC", ConDispositivo("""SYSTEM:head -c 16 >/dev/null; printf abc; sleep 9""",
+                                                                   Function()
+                                                                       Assert.True(EP.Recibir())
+                                                                       Dim e As String = Nothing
+                                                                       Ev.TryTake(e, 10000)
+                                                                       Return e
+                                                                   End Function))
     End Sub
 
     <Fact>

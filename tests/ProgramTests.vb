@@ -112,7 +112,12 @@ Public Class ProgramTests
         Assert.Contains("MOV 2, v10", D)
         Assert.Equal(D, CType(F.tabPrg.SelectedTab.Controls(0), TextBox).Text)
 
+        Dim Xls As String = Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, "Ejemplo_GSM.xls")
+        File.Delete(Xls)
         Using I As New FormInspectEqu
+            I.Show() ' an empty list, no row selected: nothing to export or copy
+            I.cmdExpXls.PerformClick() : I.cmdExpClp.PerformClick() : I.cmdSel2Clip.PerformClick()
+            Assert.Empty(File.ReadAllText(Xls)) : File.Delete(Xls)
             F.LlenaEQUs(I.lstvE)
             Dim Fila = Function(n As Integer) I.lstvE.Items(n).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text).ToArray
             Assert.Equal({"NIVEL", "1", "Nivel del tanque", "v10", "11", "INT", "2"}, Fila(1))
@@ -120,9 +125,7 @@ Public Class ProgramTests
             Assert.Equal({"PUERTA", "5", "Contacto de puerta", "i0.0", (A.AreaV + A.AreaM + 1).ToString & ".0", "BOOL", "2"}, Fila(5))
             Assert.Equal((A.AreaV + A.AreaM + A.AreaI + A.AreaQ + A.AreaAI + A.AreaAQ + A.AreaSM + 1).ToString, Fila(7)(4)) ' tp0
 
-            Dim Xls As String = Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, "Ejemplo_GSM.xls")
-            File.Delete(Xls)
-            I.Show() : I.cmdExpXls.PerformClick()
+            I.cmdExpXls.PerformClick()
             Dim L As String() = File.ReadAllLines(Xls)
             Assert.Equal(8, L.Length)
             Assert.Equal("NIVEL" & vbTab & "11" & vbTab & "'Nivel del tanque", L(1))
@@ -172,6 +175,7 @@ Public Class ProgramTests
         Dim Nd As TreeNode = O.trvOp.Nodes("Chile").Nodes("Entel PCS")
         O.trvOp.SelectedNode = Nd
         Assert.Equal("País: Chile" & vbCrLf & "Operadora: Entel PCS", O.lbOper.Text)
+        Assert.Equal("entel pcs", Nd.ImageKey) ' its logo, selected or not
         Assert.Equal("entel pcs", Nd.SelectedImageKey)
         Assert.Equal(0, CType(O.imlOpers.Images(9), Drawing.Bitmap).GetPixel(8, 8).A) ' blank: transparent
         O.cmdAcept.PerformClick()

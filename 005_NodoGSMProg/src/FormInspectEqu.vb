@@ -26,7 +26,7 @@ Public Class FormInspectEqu
         Dim sr As StreamWriter
         Dim cad As String
 
-        pb1.Maximum = lstvE.Items.Count - 1
+        pb1.Maximum = Math.Max(lstvE.Items.Count - 1, 0)
 
         pb1.Value = 0
         lbInf.Text = ""
@@ -59,7 +59,7 @@ Public Class FormInspectEqu
         Dim cad As String
         Dim Acu As String = ""
 
-        pb1.Maximum = lstvE.Items.Count - 1
+        pb1.Maximum = Math.Max(lstvE.Items.Count - 1, 0)
 
         pb1.Value = 0
         lbInf.Text = ""
@@ -69,7 +69,7 @@ Public Class FormInspectEqu
             Acu &= cad & vbCrLf
             pb1.Value = Ix
         Next
-        Clipboard.SetText(Acu)
+        If Acu <> "" Then Clipboard.SetText(Acu)
         lbInf.Text = "Lista de variablex copiada al portapapeles"
     End Sub
 
@@ -116,7 +116,7 @@ Public Class FormInspectEqu
     End Function
 
     Private Sub cmdSel2Clip_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSel2Clip.Click
-        Clipboard.SetText(txtSelItm.Text)
+        If txtSelItm.Text <> "" Then Clipboard.SetText(txtSelItm.Text)
     End Sub
 
     Private Sub mnCopiarNombreEqu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnCopiarNombreEqu.Click

@@ -56,11 +56,11 @@ Public Class FormOperLst
         End If
         Op = Op.ToLower
         If imlOpers.Images.IndexOfKey(Op) >= 0 Then
-            Nd.StateImageKey = Op.ToLower
+            Nd.ImageKey = Op.ToLower
             Nd.SelectedImageKey = Op.ToLower
 
         Else
-            Nd.StateImageKey = ""
+            Nd.ImageKey = ""
             Nd.SelectedImageKey = ""
         End If
     End Sub

@@ -80,6 +80,8 @@ Public Class clsDescompliaCP121
         Dim SVal As Int16
         Dim DVal As Double
         Dim SGLE As Single
+        Dim LinAdr As New List(Of Integer)  ' offset and position in Out of each line written
+        Dim LinPos As New List(Of Integer)
 
         If Not IO.File.Exists(FName) Then Return Nothing
 
@@ -268,9 +270,10 @@ Public Class clsDescompliaCP121
 
             If LC.JmpAdr.Count Then
 
-                ' A label is attached only when a jump naming this address was decoded earlier, so
-                ' only forward jumps get one. The match uses the raw stored address, which must
-                ' equal the instruction's file offset counted from the header start.
+                ' A label is attached here when a jump naming this address was decoded earlier
+                ' (forward jumps); backward jumps get theirs after the loop. The match uses the raw
+                ' stored address, which must equal the instruction's file offset counted from the
+                ' header start.
                 i = LC.JmpAdr.IndexOf(AVal)
                 If i >= 0 Then
                     ' Aca viene la autocorreccion del espaciado, en si no se calcula, se sabe que si pasa los tres 
@@ -280,11 +283,22 @@ Public Class clsDescompliaCP121
                 End If
             End If
 
+            LinAdr.Add(AVal) : LinPos.Add(Out.Length)
             Out = Out & Tmp & VbCrLf
             iVar = iVar - 1
             iVar += 1
 
         End While
+
+        ' Lines named only by later (backward) jumps still start with a tab: they get their label,
+        ' from the last line up so the positions before stay valid.
+        For k As Integer = LinAdr.Count - 1 To 0 Step -1
+            i = LC.JmpAdr.IndexOf(LinAdr(k))
+            If i >= 0 AndAlso Out.Chars(LinPos(k)) = vbTab Then
+                Out = Out.Insert(LinPos(k), LC.JmpLbl(i))
+                If LC.JmpLbl(i).Length >= 4 Then Out = Out.Remove(LinPos(k) + LC.JmpLbl(i).Length, 1)
+            End If
+        Next
 
         Return Out
 

@@ -38,14 +38,14 @@ Public Class clsCPGSM
                 SalPRG(3) = SalPRG(3) Or &HB
         End Select
 
-        ' bit 3: 0 1
+        ' bit 2: 0 1
         '       0-> 1 bit de Stop
         '       1-> 2 bits de stop
         Select Case _stopBits
             Case "1"
                 SalPRG(3) = SalPRG(3) And Not &H4
             Case "2"
-                SalPRG(3) = SalPRG(3) Or 100
+                SalPRG(3) = SalPRG(3) Or &H4
         End Select
         ' The baud rate must be below 65536, or the high byte overflows the Byte store.
         SalPRG(4) = lBaudiosCom2 And &HFF
@@ -174,7 +174,7 @@ Public Class clsCPGSM
         Dim Z As Int32
 
         crc = New clsCRC16
-        Z = crc.CRC16(R, 0, 0)
+        Z = crc.CRC16(R, R.Length, 0)
         ' The frame is accepted only when CRC16 yields zero over it.
         If Z = 0 Then Return True
         Return False

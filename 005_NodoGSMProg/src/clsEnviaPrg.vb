@@ -150,6 +150,8 @@ Public Class clsEnviaPrg
             .Handshake = IO.Ports.Handshake.None
         End With
         LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Enviando
+        ' The close command of an earlier unanswered send would close the port during the waits below.
+        LC.CmdTmr = E_CMD_timer.Nada
         req = New clsCPGSM
         req.PreparaParaEnvio(LC.ArchivoEnviar, 0, RecalculaCRC, OtroID)
         LC.PRG = req.PRG
@@ -213,11 +215,11 @@ Public Class clsEnviaPrg
 
         SdTmr = LC.TiempoBorrado / 512 * 12560
         ' Worked example for the erase wait: TiempoBorrado = 512 gives 12560 above, 13 here after
-        ' rounding to Integer, and 20 ms after the 50 % margin below. TiempoBorrado must be big
-        ' enough to keep the result above zero, because Timers.Timer rejects an interval of zero.
+        ' rounding to Integer, and 20 ms after the 50 % margin below. Timers.Timer rejects an
+        ' interval of zero, so a small TiempoBorrado waits 1 ms.
         SdTmr = SdTmr / 1000
         SdTmr = SdTmr + SdTmr / 2
-        TmrDmr.Interval = SdTmr
+        TmrDmr.Interval = Math.Max(SdTmr, 1)
         TmrDmr.Enabled = True
 
         ' ENVIA TRANSFERENCIA PC ESTADO RECEPCION  A NODOGSM.
@@ -229,8 +231,7 @@ Public Class clsEnviaPrg
         While TmrDmr.Enabled
         End While
 
-        ' If CmdTmr is still Cerrar_puerto_y_liberar from an earlier send, the TmrDmr handler may
-        ' have closed the port during the waits. So the port is reopened and DTR/RTS are raised
+        ' Should the port have been closed during the waits, it is reopened and DTR/RTS are raised
         ' again before the transfer.
         If Not COM.IsOpen Then
             COM.Open()
@@ -339,6 +340,8 @@ Public Class clsEnviaPrg
         COM.DtrEnable = True
         COM.RtsEnable = True
         LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Recibiendo
+        ' The close command of an earlier unanswered send would close the port mid-reception.
+        LC.CmdTmr = E_CMD_timer.Nada
         Try
             COM.Write(LC.Hdr, 0, LC.Hdr.Length)
         Catch ex As Exception
@@ -395,7 +398,7 @@ Public Class clsEnviaPrg
                     LC.UltimoError = "No hay respuesta o falla de comunicación"
                     RaiseEvent TransaccionConcluida(LC.UltimoError, Modelo_situaciones.SinRta)
                 Else
-                    Cnt = r1.GetLength(0) - 16
+                    Cnt = r1.GetLength(0) - 17
                     ' A frame has 01 at j+1, 03 at j+2 and 20 at j+4. The 16 bytes j+1..j+16 must
                     ' XOR to zero. A header match with a bad XOR keeps the scan going.
                     For j = 0 To Cnt Step 1
@@ -462,6 +465,7 @@ Public Class clsEnviaPrg
                     GC.Collect()
                     LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Libre
                     MessageBox.Show(ex.Message, "Error recepción", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
                 End Try
 
                 LC.ProcesoEnCurso = Modelo_ProcesoEnCurso.Libre
@@ -477,16 +481,18 @@ Public Class clsEnviaPrg
                     Exit Sub
                 End If
 
-                ' In this branch RecibidoBin is not assigned. ProgRecibido below carries whatever
-                ' it held before, and a CRC failure leaves the Select before that event.
+                ' A short reply is passed on whole when its CRC checks; else its failure is reported.
                 If R.Length < 16 Then
                     msg = "Bytes recibidos " & R.Length.ToString
                     req = New clsCPGSM
                     If Not req.VerificaCRC(R) Then
                         Beep()
                         msg = "Recibido no da CRC"
+                        LC.UltimoError = msg
+                        RaiseEvent TransaccionConcluida(msg, Modelo_situaciones.ErrorCom)
                         Exit Select
                     End If
+                    LC.RecibidoBin = R
 
                 Else
                     ' This is the echo of the request header. When it is found at ec, the program
