@@ -82,7 +82,7 @@ Public Class NumericTextBoxTests
         C.Text = "10.0.0.255"
         Assert.True(C.IsValidIP)
         Assert.Equal(&HA0000FFUI, C.IPu32)
-        For Each mal In {"192.168.1.256", "10.0.0", "1.2.3.4.5", ""}
+        For Each mal In {"192.168.1.256", "10.0.0", "1.2.3.4.5", "", "192.168.1.", "1a.2.3.4"}
             C.Text = mal
             Assert.False(C.IsValidIP, mal)
         Next

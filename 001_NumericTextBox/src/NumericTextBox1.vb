@@ -219,10 +219,10 @@ Public Class NumericTextBox1
                 Return False
             End If
 
-            ' Each part must read between 0 and 255 through Val, and an empty part reads as 0.
+            ' Each part must be digits alone, from 0 to 255; an empty part is not valid.
             For i = 0 To arr.Length - 1
 
-                If Val(arr(i)) > 255 Or Val(arr(i)) < 0 Then
+                If Not Byte.TryParse(arr(i), Globalization.NumberStyles.None, Nothing, Nothing) Then
                     Return False
                 End If
 
