@@ -512,9 +512,9 @@ Public Class NumericTextBox1
 
             Case Else
 
-                ' With OnlyNum, every character not caught by an earlier case is blocked,
-                ' including the minus sign.
-                If Me._OnlyNum Then e.Handled = True
+                ' With OnlyNum or IpFormat, every character not caught by an earlier case is
+                ' blocked, including the minus sign.
+                If Me._OnlyNum Or Me._IpFormat Then e.Handled = True
         End Select
 
     End Sub
