@@ -95,6 +95,11 @@ Public Class CompilaTests
         Assert.Equal(CByte(&H14), C(1)(9))
         Assert.Null(C(2))
         Assert.Empty(Msgs)
+        ' A comment line among the declarations declares nothing.
+        File.WriteAllLines(otro, {"[DESCRIPTION]", "CPU=CP121", "[SECTION EQU]", "; niveles", "N EQU v1"})
+        Assert.True(C.LoadFuente(otro))
+        Assert.Equal({"N"}, C.ListaEQUs)
+        Assert.Empty(Msgs)
     End Sub
 
     <Fact>

@@ -2993,6 +2993,7 @@ Public Class Compila
     ''' </summary>
     Private Function GetEQU(ByVal L As String) As Boolean
         Dim Ar() As String = ParseLine(L)
+        If IsNothing(Ar) Then Return True ' A comment-only line declares nothing.
         If Ar.Length < 3 Then
             Return False
         End If
