@@ -197,6 +197,20 @@ Public Class CompilaTests
         Assert.Contains("/!\Lin_3_0: (A) salto hacia atrás o fuera de su bloque", Msgs)
         ' A source without menu items: the menu is left out.
         Assert.Contains("Sin menú: no hay ítems de menú", Msgs)
+
+        ' A constant written .5 is a single (4 bytes) as 0.5 is, also where "." groups thousands (es-AR);
+        ' a typed one (DI#) sizes only itself.
+        Dim dsc As String = Path.Combine(Carpeta(), "PAR.DSC")
+        File.WriteAllText(dsc, File.ReadAllText(Src("GSM_ROM_100.DSC")) & vbLf & "[INSTRUCCION PAR]" & vbLf & "Variante = &H0601 | C32 0 9 | C16 0 9")
+        Assert.True(C.LoadDescriptor(dsc))
+        Assert.True(C.LoadFuente(Fuente("MOV .5, TENSION", "PAR DI#5, 3", "END")))
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-AR")
+        Dim ok As Boolean = C.CompilarAhora(False, True)
+        Threading.Thread.CurrentThread.CurrentCulture = cultura
+        Assert.True(ok)
+        Assert.Equal(New Byte() {6, 2, 0, 0, 0, &H3F, &H64, 1, 1, 6, 5, 0, 0, 0, 3, 0},
+                     File.ReadAllBytes(Path.ChangeExtension(C.ArchivoFuente, ".obj")).Skip(16).Take(16).ToArray)
     End Sub
 
     <Fact>

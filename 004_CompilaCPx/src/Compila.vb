@@ -1057,6 +1057,7 @@ Public Class Compila
         For i As Integer = Arg1st + 0 To Arg.Length - 1
             If Arg(i) = "" Then Continue For
             Dim ArgOrg As String = Arg(i)
+            TallaCte = -1 ' Each argument's size is its own.
             ' A leading dot such as .5 is completed to 0.5 and forces a single-precision constant.
             If Not IsNumeric(Arg(i)) And Arg(i).StartsWith(".") Then
                 If IsNumeric("0" & Arg(i)) Then
@@ -1097,7 +1098,7 @@ Public Class Compila
                         EQ.Talla = TallaCte
                         Select Case TallaCte
                             Case ClassEQU.ClassEQU.E_Talla.INT : EQ.NumBytes = 2
-                            Case ClassEQU.ClassEQU.E_Talla.LNG : EQ.NumBytes = 4
+                            Case ClassEQU.ClassEQU.E_Talla.LNG, ClassEQU.ClassEQU.E_Talla.SNG : EQ.NumBytes = 4
                         End Select
                     Else
                         ' Otherwise the size follows the value. A decimal point or a value outside
