@@ -2933,8 +2933,8 @@ Public Class Compila
     End Function
 
     ''' <summary>
-    ''' Only digits, signs, one '.' or one ',' are allowed, never both. An empty string counts as
-    ''' numeric.
+    ''' Only digits, one sign ('+' or '-') and one '.' or one ',' are allowed. An empty string counts
+    ''' as numeric.
     ''' </summary>
     Function MyIsNumeric(ByVal Num As String) As Boolean
         Dim nP, ps, nM, ms As Integer
@@ -2946,7 +2946,9 @@ Public Class Compila
         For Each c As Char In Num
             Select Case c
                 Case "+"c
+                    ms = ms + 1
                 Case "-"c
+                    nM = nM + 1
                 Case "0"c To "9"c
                 Case "."c
                     nP = nP + 1
