@@ -1546,6 +1546,11 @@ Public Class Compila
                             Case ClassEQU.ClassEQU.E_Talla.LNG
                             Case ClassEQU.ClassEQU.E_Talla.SNG
                         End Select
+                        ' The byte part must lie inside its area, as for any other operand.
+                        If Not CheckAddress(PC.EQs.Item(i), 0).Rtdo Then
+                            PC.Rto = False
+                            PC.Msg = PC.Msg & String.Format(resources.GetString("vb_excede"), (i + 1).ToString) & vbCrLf
+                        End If
 
                         Dim cEQ As ClassEQU.ClassEQU.Modelo_EQU = PC.EQs.Item(i)
                         With cEQ
