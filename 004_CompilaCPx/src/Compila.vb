@@ -1846,6 +1846,7 @@ Public Class Compila
                             If CreaDbg Then DbgFile(Dbg, p, 0, LC.Fuente(i), "", UltimoError.Msg)
                             UltimoError.Msg = ""
                             nErr = nErr + 1
+                            Continue For
                         Else
                             SnglVl = True
                             ' ss = 1 makes InstByArg start reading arguments at token 2, after the
