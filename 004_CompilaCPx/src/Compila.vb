@@ -523,8 +523,8 @@ Public Class Compila
         Get
             Dim R As String = My.Application.Info.Version.Major.ToString
             R = R & "." & My.Application.Info.Version.Minor.ToString
-            R = R & "." & My.Application.Info.Version.Revision.ToString
             R = R & "." & My.Application.Info.Version.Build.ToString
+            R = R & "." & My.Application.Info.Version.Revision.ToString
             Return R
         End Get
     End Property
