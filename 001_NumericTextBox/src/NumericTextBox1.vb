@@ -142,10 +142,7 @@ Public Class NumericTextBox1
     Public ReadOnly Property Value_Double() As Double
         Get
 
-            Dim NewStr As String = Me.Text.Replace(",", ".")
-            Dim DoubleValue As Double = Val(NewStr)
-
-            Return DoubleValue
+            Return Val(Me.Text.Replace(",", "."))
 
         End Get
     End Property
@@ -167,11 +164,9 @@ Public Class NumericTextBox1
 
         Get
 
-            Dim b As Byte()
             ' Encoding.Default is the machine's ANSI code page, so the same text may give
             ' different bytes on other systems.
-            b = System.Text.Encoding.Default.GetBytes(Me.Text)
-            Return b
+            Return System.Text.Encoding.Default.GetBytes(Me.Text)
 
         End Get
 
@@ -428,8 +423,6 @@ Public Class NumericTextBox1
 
     Private Sub NumericTextBox1_KeyPress(ByVal Sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
 
-        Dim TB1 As TextBox = Sender
-
         Select Case e.KeyChar.ToString
 
             Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
@@ -441,7 +434,7 @@ Public Class NumericTextBox1
 
                     Dim CntStr As Integer = 0
 
-                    For Each ch As Char In TB1.Text.ToCharArray
+                    For Each ch As Char In Me.Text.ToCharArray
 
                         If ch = "." Then CntStr += 1
 
@@ -460,7 +453,7 @@ Public Class NumericTextBox1
                     End If
 
                     ' Only one decimal separator is allowed, whether "," or ".".
-                    If TB1.Text.IndexOf(",") >= 0 Or TB1.Text.IndexOf(".") >= 0 Then
+                    If Me.Text.IndexOf(",") >= 0 Or Me.Text.IndexOf(".") >= 0 Then
                         e.Handled = True
                         Exit Sub
                     End If
@@ -475,7 +468,7 @@ Public Class NumericTextBox1
                     Exit Sub
                 End If
 
-                If TB1.Text.IndexOf(",") >= 0 Or TB1.Text.IndexOf(".") >= 0 Then
+                If Me.Text.IndexOf(",") >= 0 Or Me.Text.IndexOf(".") >= 0 Then
                     e.Handled = True
                     Exit Sub
                 End If
@@ -490,15 +483,15 @@ Public Class NumericTextBox1
                     Try
                         ' Any failure to evaluate shows "Error" in the box instead of raising an
                         ' exception.
-                        Dim DoubleVal As Double = Mathematical.Expression.Evaluate(TB1.Text)
-                        TB1.Text = DoubleVal.ToString
-                        TB1.SelectionLength = 0
+                        Dim DoubleVal As Double = Mathematical.Expression.Evaluate(Me.Text)
+                        Me.Text = DoubleVal.ToString
+                        Me.SelectionLength = 0
                         ' The result's ToString may use a comma under the current culture; this
                         ' turns it into a period so Val reads it correctly later.
-                        TB1.Text = TB1.Text.Replace(",", ".")
-                        TB1.SelectionStart = TB1.Text.Length
+                        Me.Text = Me.Text.Replace(",", ".")
+                        Me.SelectionStart = Me.Text.Length
                     Catch ex As Exception
-                        TB1.Text = "Error"
+                        Me.Text = "Error"
                     End Try
                     ' Marking Enter as handled stops the key from reaching the base text box.
                     e.Handled = True
@@ -507,7 +500,7 @@ Public Class NumericTextBox1
             Case Chr(27) 'cualquier código que quieras
 
                 ' Escape always clears the text, whatever the other settings.
-                TB1.Text = ""
+                Me.Text = ""
                 e.Handled = True
 
             Case Else
@@ -518,13 +511,6 @@ Public Class NumericTextBox1
         End Select
 
     End Sub
-
-    Private Sub TB1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-
-
-
-    End Sub
-
 
     Public Overrides Property Text() As String
         Get
