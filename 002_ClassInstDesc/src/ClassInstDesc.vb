@@ -58,8 +58,7 @@ Public Class ClassInstruccion
     Public Property EjecucionIncondicional() As Boolean
         Get
             ' The And leaves only the Incondicional bit; any nonzero result converts to True.
-            Dim TmpFlag As Boolean = Instruccion.FLAGS And ClassSubInstruccion.E_FLAGS.Incondicional
-            EjecucionIncondicional = TmpFlag
+            EjecucionIncondicional = Instruccion.FLAGS And ClassSubInstruccion.E_FLAGS.Incondicional
         End Get
         Set(ByVal value As Boolean)
             ' Or and And Not touch only the Incondicional bit and keep the other flags.
@@ -249,8 +248,7 @@ Public Class ClassInstruccion
     Public ReadOnly Property OR_able() As Boolean
         Get
             ' True when the Is_LDR_ORable bit (&H800) is set, whatever the other flags hold.
-            Dim tmp As ClassSubInstruccion.E_FLAGS = Instruccion.FLAGS And ClassSubInstruccion.E_FLAGS.Is_LDR_ORable
-            OR_able = tmp <> 0
+            OR_able = (Instruccion.FLAGS And ClassSubInstruccion.E_FLAGS.Is_LDR_ORable) <> 0
         End Get
     End Property
 
@@ -280,8 +278,7 @@ Public Class ClassInstruccion
 
         ' Convert byte[] to Base64 String
 
-        Dim base64String As String = Convert.ToBase64String(imageBytes)
-        Return base64String
+        Return Convert.ToBase64String(imageBytes)
     End Function
 
     ''' <summary>
@@ -297,15 +294,13 @@ Public Class ClassInstruccion
         End If
 
         Dim imageBytes() As Byte = Convert.FromBase64String(base64String)
-        Dim im As Image
         Dim ms As New MemoryStream(imageBytes, 0, imageBytes.Length)
 
         ' Convert byte[] to Image
         ms.Write(imageBytes, 0, imageBytes.Length)
         ' The stream is not closed because an Image read with FromStream needs its stream for as
         ' long as the image lives.
-        im = Image.FromStream(ms, True)
-        Return im
+        Return Image.FromStream(ms, True)
     End Function
 
 #End Region
@@ -431,8 +426,7 @@ Public Class ClassSubInstruccion
 
     Public Property EjecucionIncondicional() As Boolean
         Get
-            Dim TmpFlag As Boolean = Instruccion.FLAGS And E_FLAGS.Incondicional
-            EjecucionIncondicional = TmpFlag
+            EjecucionIncondicional = Instruccion.FLAGS And E_FLAGS.Incondicional
         End Get
         Set(ByVal value As Boolean)
             If value = True Then
