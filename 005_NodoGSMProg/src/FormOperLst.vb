@@ -2,7 +2,7 @@ Public Class FormOperLst
 
     Private Sub FormOperLst_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Esc closes the list the same way as Cancel.
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             cmdCancel.PerformClick()
         End If
     End Sub

@@ -7,10 +7,10 @@ Public Class frmInputMonVal
 
     Private Sub nmValor_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles nmValor.KeyPress
         ' Enter and Esc reach the buttons, whose DialogResult closes the dialog.
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = Chr(Keys.Enter) Then
             Me.cmdOK.PerformClick()
         End If
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             Me.cmdCancel.PerformClick()
         End If
     End Sub
@@ -42,10 +42,10 @@ Public Class frmInputMonVal
     End Sub
 
     Private Sub frmInputMonVal_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             Me.cmdCancel.PerformClick()
         End If
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = Chr(Keys.Enter) Then
             Me.cmdOK.PerformClick()
         End If
     End Sub
