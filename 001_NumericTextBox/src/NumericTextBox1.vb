@@ -475,9 +475,9 @@ Public Class NumericTextBox1
 
             ' Backspace needs its own case so that OnlyNum, handled under Case Else, does not
             ' block it.
-            Case Chr(8)
+            Case Chr(Keys.Back)
 
-            Case Chr(13)
+            Case Chr(Keys.Enter)
 
                 If Me._EvalExpress Then
                     Try
@@ -497,7 +497,7 @@ Public Class NumericTextBox1
                     e.Handled = True
                 End If
 
-            Case Chr(27) 'cualquier código que quieras
+            Case Chr(Keys.Escape) 'cualquier código que quieras
 
                 ' Escape always clears the text, whatever the other settings.
                 Me.Text = ""
