@@ -624,7 +624,7 @@ Partial Public Class ModBus1
                 COM.PortName = "COM" & GL.COM.Puerto.ToString
                 COM.Open()
             Catch ex As Exception
-                Return "No se puede usar el puerto " & COM.PortName.ToString
+                Return "No se puede usar el puerto " & COM.PortName
             End Try
             Try
                 COM.Close()

@@ -182,14 +182,14 @@ Partial Public Class ModBus1
             ' With no echo, the CRC covers the whole buffer. LongTrama = 1 makes the reply start
             ' at idxEco + LongTrama = 0. A zero CRC result is taken as a valid frame.
             If idxEco = -1 Then
-                crcTx = crc16.CRC16(RxBytes, RxBytes.Length - 0, 0)
+                crcTx = crc16.CRC16(RxBytes, RxBytes.Length, 0)
                 LongTrama = 1
             Else
                 If GL.Sts.EsperandoRta Then
                     ' With an echo, the reply starts at idxEco plus the length of the sent frame.
                     LongTrama = GL.Sts.UltimoTxLen
                     If RxBytes.Length < LongTrama Then
-                        crcTx = crc16.CRC16(RxBytes, RxBytes.Length - 0, 0)
+                        crcTx = crc16.CRC16(RxBytes, RxBytes.Length, 0)
                     ElseIf RxBytes.Length = LongTrama Then
                         ' If the buffer matches the sent length and ends with the sent CRC, crcTx
                         ' stays 0 and the buffer counts as valid. For functions 5 and 6 a normal
@@ -199,7 +199,7 @@ Partial Public Class ModBus1
                         TwoB(0) = RxBytes(RxBytes.Length - 1)
                         TwoB(1) = RxBytes(RxBytes.Length - 2)
                         If BitConverter.ToUInt16(TwoB, 0) <> GL.Sts.UltimoTxCRC Then
-                            crcTx = crc16.CRC16(RxBytes, RxBytes.Length - 0, 0)
+                            crcTx = crc16.CRC16(RxBytes, RxBytes.Length, 0)
                             If crcTx = 0 Then
                                 LongTrama = 0
 
@@ -233,7 +233,7 @@ Partial Public Class ModBus1
                                     Exit Sub
                                 End If
                             Else
-                                crcTx = crc16.CRC16(RxBytes, RxBytes.Length - 0, 0)
+                                crcTx = crc16.CRC16(RxBytes, RxBytes.Length, 0)
                                 If crcTx = 0 Then
                                     LongTrama = 0
                                 End If
