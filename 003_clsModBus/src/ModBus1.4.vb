@@ -238,44 +238,44 @@ Partial Public Class ModBus1
         '7  OR LB
         '8  CRC
         '9  CRC
-        Dim rINT(9) As Byte
+        Dim NuevoPaq(9) As Byte
         ' For nBit = 3, Andval becomes 0xFFF7 and OrVal 0x0008 when setting. An nBit above 15
         ' overflows UInt16 and throws.
         Dim Andval As UInt16 = Math.Pow(2, nBit)
         Andval = Not Andval
         Dim OrVal As UInt16 = 0
         If bVal Then OrVal = Math.Pow(2, nBit)
-        rINT(0) = ID
-        rINT(1) = &H16
+        NuevoPaq(0) = ID
+        NuevoPaq(1) = &H16
         Dim rBytes() As Byte
         ' Direc - 1 is an Integer here. BitConverter is little-endian on .NET Framework, so index
         ' 1 is the high byte.
         rBytes = BitConverter.GetBytes(Direc - 1)
-        rINT(2) = rBytes(1)
-        rINT(3) = rBytes(0)
+        NuevoPaq(2) = rBytes(1)
+        NuevoPaq(3) = rBytes(0)
 
         rBytes = BitConverter.GetBytes(Andval)
-        rINT(4) = rBytes(1)
-        rINT(5) = rBytes(0)
+        NuevoPaq(4) = rBytes(1)
+        NuevoPaq(5) = rBytes(0)
 
 
         rBytes = BitConverter.GetBytes(OrVal)
-        rINT(6) = rBytes(1)
-        rINT(7) = rBytes(0)
+        NuevoPaq(6) = rBytes(1)
+        NuevoPaq(7) = rBytes(0)
 
         Dim crc16 As New clsCRC16
         ' OrVal is reused to hold the CRC.
-        OrVal = crc16.CRC16(rINT, rINT.Length - 2, 0)
+        OrVal = crc16.CRC16(NuevoPaq, NuevoPaq.Length - 2, 0)
         GL.Sts.UltimoTxCRC = OrVal
         rBytes = BitConverter.GetBytes(OrVal)
-        rINT(8) = rBytes(1)
-        rINT(9) = rBytes(0)
-        Array.Copy(rINT, GL.Sts.UltimoTxParc, 4)
-        GL.Sts.UltimoTxLen = rINT.Length
+        NuevoPaq(8) = rBytes(1)
+        NuevoPaq(9) = rBytes(0)
+        Array.Copy(NuevoPaq, GL.Sts.UltimoTxParc, 4)
+        GL.Sts.UltimoTxLen = NuevoPaq.Length
 
         Rx.Clear()
         GL.Sts.COM_Ultimo_Evento = Modelo_Sts_Comunicacion.EnviandoEscrit
-        WrCom(rINT, 0)
+        WrCom(NuevoPaq, 0)
 
         ErRxCnt += 1
         GL.Sts.EsperandoRta = True
@@ -408,103 +408,103 @@ Partial Public Class ModBus1
         End If
         If Not CfgCom() Then Return 9 'Modelo_Estados_Lectura.PuertoEnUso
 
-        Dim HPB As Modelo_Union
+        Dim uHelper As Modelo_Union
         ' The byte count is the coil count divided by 8, rounded up, so 10 coils give 2 bytes and
         ' an 11-byte frame.
-        HPB.Short0 = Dato.Length \ 8
+        uHelper.Short0 = Dato.Length \ 8
         If Dato.Length Mod 8 <> 0 Then
-            HPB.Short0 += 1
+            uHelper.Short0 += 1
         End If
-        Dim P(HPB.Short0 + 8) As Byte
-        ' Stored before HPB is reused for the address.
-        P(6) = HPB.Byte0
+        Dim P(uHelper.Short0 + 8) As Byte
+        ' Stored before uHelper is reused for the address.
+        P(6) = uHelper.Byte0
         P(0) = ID
         P(1) = &HF
-        HPB.uShrt0 = Direc - 1
-        P(2) = HPB.Byte1
-        P(3) = HPB.Byte0
+        uHelper.uShrt0 = Direc - 1
+        P(2) = uHelper.Byte1
+        P(3) = uHelper.Byte0
 
-        HPB.uShrt0 = Dato.Length
-        P(4) = HPB.Byte1
-        P(5) = HPB.Byte0
-        HPB.uLng = 0
+        uHelper.uShrt0 = Dato.Length
+        P(4) = uHelper.Byte1
+        P(5) = uHelper.Byte0
+        uHelper.uLng = 0
         ' Coils are shifted in from last to first, so Dato(0) lands in bit 0 of Byte0. For
         ' example, {1,0,1} gives Byte0 = 5.
         For ct As Integer = Dato.Length - 1 To 0 Step -1
-            HPB.uLng = CULng(HPB.uLng * 2)
-            HPB.Byte0 = HPB.Byte0 Or (Dato(ct) And 1)
+            uHelper.uLng = CULng(uHelper.uLng * 2)
+            uHelper.Byte0 = uHelper.Byte0 Or (Dato(ct) And 1)
 
         Next
         ' Exactly byte-count bytes are copied, lowest coils first.
         Select Case P(6) - 1
             Case 0
 
-                P(7) = HPB.Byte0
+                P(7) = uHelper.Byte0
 
             Case 1
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
 
             Case 2
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
 
             Case 3
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
-                P(10) = HPB.Byte3
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
+                P(10) = uHelper.Byte3
 
             Case 4
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
-                P(10) = HPB.Byte3
-                P(11) = HPB.Byte4
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
+                P(10) = uHelper.Byte3
+                P(11) = uHelper.Byte4
 
             Case 5
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
-                P(10) = HPB.Byte3
-                P(11) = HPB.Byte4
-                P(12) = HPB.Byte5
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
+                P(10) = uHelper.Byte3
+                P(11) = uHelper.Byte4
+                P(12) = uHelper.Byte5
 
             Case 6
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
-                P(10) = HPB.Byte3
-                P(11) = HPB.Byte4
-                P(12) = HPB.Byte5
-                P(13) = HPB.Byte6
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
+                P(10) = uHelper.Byte3
+                P(11) = uHelper.Byte4
+                P(12) = uHelper.Byte5
+                P(13) = uHelper.Byte6
 
             Case 7
 
-                P(7) = HPB.Byte0
-                P(8) = HPB.Byte1
-                P(9) = HPB.Byte2
-                P(10) = HPB.Byte3
-                P(11) = HPB.Byte4
-                P(12) = HPB.Byte5
-                P(13) = HPB.Byte6
-                P(14) = HPB.Byte7
+                P(7) = uHelper.Byte0
+                P(8) = uHelper.Byte1
+                P(9) = uHelper.Byte2
+                P(10) = uHelper.Byte3
+                P(11) = uHelper.Byte4
+                P(12) = uHelper.Byte5
+                P(13) = uHelper.Byte6
+                P(14) = uHelper.Byte7
 
         End Select
 
         Dim crc16 As New clsCRC16
 
-        HPB.uShrt0 = crc16.CRC16(P, P.Length - 2, 0)
-        GL.Sts.UltimoTxCRC = HPB.uShrt0
-        P(P.Length - 2) = HPB.Byte1
-        P(P.Length - 1) = HPB.Byte0
+        uHelper.uShrt0 = crc16.CRC16(P, P.Length - 2, 0)
+        GL.Sts.UltimoTxCRC = uHelper.uShrt0
+        P(P.Length - 2) = uHelper.Byte1
+        P(P.Length - 1) = uHelper.Byte0
         Array.Copy(P, GL.Sts.UltimoTxParc, 4)
         GL.Sts.UltimoTxLen = P.Length
         Rx.Clear()
