@@ -326,8 +326,7 @@ Partial Public Class ModBus1
                         For ct As Integer = 10 + LongTrama + idxEco To RxBytes.Length - 3
                             ms += Chr(RxBytes(ct))
                         Next
-                        Dim nxt As Integer = RxBytes(6 + LongTrama + idxEco)
-                        RaiseEvent Identific(ms, nxt)
+                        RaiseEvent Identific(ms, RxBytes(6 + LongTrama + idxEco))
                     Case Modelo_Sts_Comunicacion.EnviandoUsrCmd
                         RaiseEvent RtaCmdUsuario(RxBytes, RxBytes.Length)
                     Case Else
