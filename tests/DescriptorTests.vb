@@ -88,7 +88,7 @@ Public Class DescriptorTests
         Assert.Equal(-1, New Descriptor().ModeloPLC_Cargado)
     End Sub
 
-    ' Compila (004) escribe el .obj y clsDescompliaCP121 (005) lo lee con el mismo descriptor: las
+    ' Compila (004) escribe el .obj y clsDescompilaCP121 (005) lo lee con el mismo descriptor: las
     ' mismas instrucciones y operandos (las direcciones salen como área + número, las etiquetas como
     ' L_ + desplazamiento en hex y las SM de palabra con su nombre de FEQU).
     <Fact>
@@ -109,7 +109,7 @@ Public Class DescriptorTests
         Assert.True(c.LoadFuente(Path.Combine(dir, "ida.txt")))
         Assert.True(c.CompilarAhora(False, True))
 
-        Dim dc As New Nodo_GSM_Prog.clsDescompliaCP121 With {.Descriptor = c.Desc}
+        Dim dc As New Nodo_GSM_Prog.clsDescompilaCP121 With {.Descriptor = c.Desc}
         Dim txt As String = Nothing
         Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
         ' Un opcode desconocido abriría un MessageBox: el hilo no debe quedar esperando.

@@ -2,7 +2,7 @@ Namespace Global.ClassPLC
 
     ''' <summary>
     ''' Escribe el programa compilado (.obj): encabezado de 16 bytes, código y menú (formato en el
-    ''' README). Hermana de clsCPGSM.SaveAsBin121; su lector es clsDescompliaCP121.
+    ''' README). Hermana de clsCPGSM.SaveAsBin121; su lector es clsDescompilaCP121.
     ''' </summary>
     Public Class clsCP121
 

@@ -2,7 +2,7 @@ Option Explicit On
 Option Infer Off
 Imports System.IO
 
-Public Class clsDescompliaCP121
+Public Class clsDescompilaCP121
 
 #Region "Miembros Globales"
 

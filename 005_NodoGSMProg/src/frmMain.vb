@@ -257,7 +257,7 @@ Public Class frmMain
     ''' Descompila el .obj con el descriptor cargado y muestra el texto en una pestaña nueva.
     ''' </summary>
     Public Function Descompilar(ByVal Arch As String) As String
-        Dim D As New clsDescompliaCP121
+        Dim D As New clsDescompilaCP121
         D.Descriptor = Cmpl.Desc
         Dim S As String = D.Descompila(Arch)
         If S Is Nothing Then Return Nothing
