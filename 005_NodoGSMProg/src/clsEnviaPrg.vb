@@ -653,7 +653,7 @@ Public Class clsEnviaPrg
         SinRta
         ErrEnvio
         Enviado
-        ecibido
+        Recibido
     End Enum
     Public Structure S_ModoPuerto
         Dim Paridad As String
