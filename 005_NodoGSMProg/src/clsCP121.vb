@@ -425,7 +425,6 @@ Public Class clsDescompilaCP121
         Dim ld() As String
         Dim i As Integer
         Dim k As Integer
-        Dim Tmp As String
 
         LC.FEQ_sm.Clear()
         LC.FEQ_na.Clear()
@@ -443,8 +442,7 @@ Public Class clsDescompilaCP121
 
 
             ld = Split(ld(1), "¨")          ' separa NV (nombre virtual) de NR (Nombre real)
-            Tmp = ld(0)
-            LC.FEQ_sm.Add(Tmp)
+            LC.FEQ_sm.Add(ld(0))
 
         Next
 
