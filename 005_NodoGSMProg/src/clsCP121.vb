@@ -285,8 +285,6 @@ Public Class clsDescompilaCP121
 
             LinAdr.Add(AVal) : LinPos.Add(Out.Length)
             Out = Out & Tmp & VbCrLf
-            iVar = iVar - 1
-            iVar += 1
 
         End While
 
