@@ -79,7 +79,7 @@ Public Class clsCPGSM
         c = New clsCRC16
         ' Bytes 0-1 are still zero here, and every other field is already filled, so the stored
         ' CRC covers the finished image.
-        crc = c.CRC16(SalPRG, SalPRG.Length - 0, 2)
+        crc = c.CRC16(SalPRG, SalPRG.Length, 2)
         SalPRG(0) = crc And &HFF
         SalPRG(1) = (crc \ 256) And &HFF
         'Salva el programa
