@@ -151,7 +151,7 @@ Public Class clsMonitor
         End Set
     End Property
 
-    Public Property LastRowview As Integer
+    Public Property LastRowView As Integer
         Get
             Return LC.Sts.Row_End
         End Get
