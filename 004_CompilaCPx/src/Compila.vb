@@ -1203,9 +1203,9 @@ Public Class Compila
             End If
 
 
-            ' When either flag bit with value 16 or 32 is set, the first argument's address
-            ' becomes a constant. The next two constants may be scaled below.
-            If (Inst.FLAGS And 48) Then
+            ' When either Is_Tp or Is_Ct is set, the first argument's address becomes a
+            ' constant. The next two constants may be scaled below.
+            If (Inst.FLAGS And (ClassSubInstruccion.E_FLAGS.Is_Tp Or ClassSubInstruccion.E_FLAGS.Is_Ct)) Then
                 If i = Arg1st Then
                     EQ.IsCte = True
                     EQ.Valor = EQ.Direc
@@ -2314,7 +2314,7 @@ Public Class Compila
             ' This branch uses fixed serial settings and a fixed jump offset instead of the values
             ' loaded from the source.
             Case "GSM"
-                CP121.ModPLC = 1101 'Esto solo es válido para los PLC's. regular.
+                CP121.ModPLC = Descriptor.Modelo_Modelos_PLC.GSM 'Esto solo es válido para los PLC's. regular.
                 CP121.RomReq = Desc.ParaCmpl.BIOS
                 CP121.BuadiosCOM2 = 9600
                 CP121.DemoraRtaCom(0) = 10
