@@ -630,7 +630,7 @@ Public Class Compila
         st = Code.nLin.ToString("D5")
         R = R & st & ": "
         ' The printed address includes OffsetJumps, so it matches jump targets in the image.
-        st = CInt(IP + Desc.ParaCmpl.OffsetJumps).ToString("X4")
+        st = (IP + Desc.ParaCmpl.OffsetJumps).ToString("X4")
         R = R & st & "  "
         If nBytes > 0 Then
             ' Bytes are printed two at a time, high byte first, so each group reads as one 16-bit
@@ -760,7 +760,7 @@ Public Class Compila
         ' two, so the counts line up in one column.
         If stI.Length < 4 Then
             stF = vbTab & vbTab & vbTab
-        ElseIf Inst.Item(0).ToString.Length > 7 Then
+        ElseIf stI.Length > 7 Then
             stF = vbTab
         Else
             stF = vbTab & vbTab
@@ -2386,11 +2386,11 @@ Public Class Compila
 
         If R(0) And R(1) Then Return resources.GetString("vb_instruccionArgumento")
         If R(0) Then
-            Dim st As String = IT.Descripcion.ToString.Replace("ç", vbCrLf)
+            Dim st As String = IT.Descripcion.Replace("ç", vbCrLf)
             Return st
         End If
         If R(1) Then
-            Dim st As String = IT2.Descripcion.ToString.Replace("ç", vbCrLf)
+            Dim st As String = IT2.Descripcion.Replace("ç", vbCrLf)
             st = "label    " & st
             Return st
         End If
@@ -2743,7 +2743,7 @@ Public Class Compila
             .Area = ClassEQU.ClassEQU.Area_de_EQU.NoDef
 
             .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.Indefinido
-            .Variable = es(0).ToString.Trim
+            .Variable = es(0).Trim
             .IsCte = False
             .IsLbl = False
             .NumBytes = 2
@@ -2774,7 +2774,7 @@ Public Class Compila
             ' I.
             If Arg.ToLower.StartsWith("ai") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.AI
-                es = Split(Arg.Substring(2, Arg.ToString.Length - 2), ".")
+                es = Split(Arg.Substring(2, Arg.Length - 2), ".")
                 .Valor = CUInt(es(0))
                 If es.Length > 1 Then
                     .IsBool = True
@@ -2791,7 +2791,7 @@ Public Class Compila
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
             ElseIf Arg.ToLower.StartsWith("aq") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.AQ
-                es = Split(Arg.Substring(2, Arg.ToString.Length - 2), ".")
+                es = Split(Arg.Substring(2, Arg.Length - 2), ".")
                 .Valor = CUInt(es(0))
                 If es.Length > 1 Then
                     .IsBool = True
@@ -2807,7 +2807,7 @@ Public Class Compila
             ElseIf Arg.ToLower.StartsWith("i") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.I
                 .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Ent_rada
-                es = Split(Arg.Substring(1, Arg.ToString.Length - 1), ".")
+                es = Split(Arg.Substring(1, Arg.Length - 1), ".")
                 .Valor = CUInt(es(0))
                 .Direc = es(0)
                 If es.Length > 1 Then
@@ -2822,7 +2822,7 @@ Public Class Compila
                 End If
             ElseIf Arg.ToLower.StartsWith("m") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.M
-                es = Split(Arg.Substring(1, Arg.ToString.Length - 1), ".")
+                es = Split(Arg.Substring(1, Arg.Length - 1), ".")
                 .Valor = CUInt(es(0))
                 .Direc = es(0)
                 If es.Length > 1 Then
@@ -2837,7 +2837,7 @@ Public Class Compila
                 End If
             ElseIf Arg.ToLower.StartsWith("q") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.Q
-                es = Split(Arg.Substring(1, Arg.ToString.Length - 1), ".")
+                es = Split(Arg.Substring(1, Arg.Length - 1), ".")
                 .Valor = CUInt(es(0))
                 .Direc = es(0)
                 If es.Length > 1 Then
@@ -2852,7 +2852,7 @@ Public Class Compila
                 End If
             ElseIf Arg.ToLower.StartsWith("sm") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.SM
-                es = Split(Arg.Substring(2, Arg.ToString.Length - 2), ".")
+                es = Split(Arg.Substring(2, Arg.Length - 2), ".")
                 .Valor = CUInt(es(0))
                 If es.Length > 1 Then
                     .IsBool = True
@@ -2867,7 +2867,7 @@ Public Class Compila
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
             ElseIf Arg.ToLower.StartsWith("v") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.V
-                es = Split(Arg.Substring(1, Arg.ToString.Length - 1), ".")
+                es = Split(Arg.Substring(1, Arg.Length - 1), ".")
                 .Valor = CUInt(es(0))
                 If es.Length > 1 Then
                     .IsBool = True
