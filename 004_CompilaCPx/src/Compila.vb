@@ -719,7 +719,6 @@ Public Class Compila
         Dim tP As Integer
         Inst = New ArrayList
         Qty = New ArrayList
-        tmp = New ArrayList
         tmp = VectStdInstAnal.Clone
         ' The last item is taken, all its copies are counted and removed, and this repeats until
         ' the list is empty.
@@ -823,9 +822,8 @@ Public Class Compila
             ' form of the second argument's type, and its byte size is changed to match.
             If (ar(0).StartsWith("C")) And Not ar(1).StartsWith("C") Then
 
-                Dim arg1 As ClassEQU.ClassEQU.Modelo_EQU = R.EQs(0)
                 ' A single-precision constant is not retyped.
-                If arg1.Talla = ClassEQU.ClassEQU.E_Talla.SNG Then Return R
+                If R.EQs(0).Talla = ClassEQU.ClassEQU.E_Talla.SNG Then Return R
                 'Puedo tener 
                 'bit, byte, int, long, float->entero(float por constante puede no ser entera, por ejemplo 0.123, 0.001, etc)
 
@@ -1240,10 +1238,8 @@ Public Class Compila
             If y.IsBool Then
                 Fir = Fir & Desc.E_TipoVariable(ClassSubInstruccion.E_TipoVariable.BOOL) & ","
             Else
-                y = R.EQs.Item(i)
                 If y.IsCte Then
-                    Dim cst As ClassEQU.ClassEQU.Modelo_EQU = R.EQs(i)
-                    Select Case cst.Talla
+                    Select Case y.Talla
                         Case ClassEQU.ClassEQU.E_Talla.BOOL
                             Fir = Fir & Desc.E_TipoVariable(ClassSubInstruccion.E_TipoVariable.C16) & ","
                         Case ClassEQU.ClassEQU.E_Talla.INT
@@ -1257,10 +1253,8 @@ Public Class Compila
                             Fir = Fir & Desc.E_TipoVariable(ClassSubInstruccion.E_TipoVariable.TEXTO) & ","
                     End Select
                 Else
-                    y = R.EQs(i)
                     If y.IsLbl Then
                         Fir = Fir & Desc.E_TipoVariable(ClassSubInstruccion.E_TipoVariable.JUMPTO) & ","
-                        y = R.EQs(i)
                         Select Case y.Talla
                             Case ClassEQU.ClassEQU.E_Talla.BOOL
                             Case ClassEQU.ClassEQU.E_Talla.INT
@@ -1268,7 +1262,6 @@ Public Class Compila
                             Case ClassEQU.ClassEQU.E_Talla.SNG
                         End Select
                     Else
-                        y = R.EQs(i)
                         Select Case y.Talla
                             Case ClassEQU.ClassEQU.E_Talla.BOOL
                                 Fir = Fir & Desc.E_TipoVariable(ClassSubInstruccion.E_TipoVariable.BOOL) & ","
@@ -2386,8 +2379,7 @@ Public Class Compila
 
         If R(0) And R(1) Then Return resources.GetString("vb_instruccionArgumento")
         If R(0) Then
-            Dim st As String = IT.Descripcion.Replace("ç", vbCrLf)
-            Return st
+            Return IT.Descripcion.Replace("ç", vbCrLf)
         End If
         If R(1) Then
             Dim st As String = IT2.Descripcion.Replace("ç", vbCrLf)
@@ -3407,8 +3399,7 @@ Public Class Compila
         Return R
     End Function
     Public Function ListaModelosReconocibles() As String()
-        Dim Models() As String = [Enum].GetNames(GetType(Descriptor.Modelo_Modelos_PLC))
-        Return Models
+        Return [Enum].GetNames(GetType(Descriptor.Modelo_Modelos_PLC))
     End Function
 #End Region
 
@@ -3431,10 +3422,8 @@ Public Class Compila
 
     Private Sub CP121_Version_del_compilador() Handles CP121.Version_del_compilador
         Dim Ar() As String = Split(Version_compilador, ".")
-        Dim Asmbly As Integer
         ' The version becomes major * 100 + minor. Example: 2.15 gives 215.
-        Asmbly = CInt(Ar(0)) * 100 + CInt(Ar(1))
-        CP121.VersionCompilador = Asmbly
+        CP121.VersionCompilador = CInt(Ar(0)) * 100 + CInt(Ar(1))
     End Sub
 
 #End Region
