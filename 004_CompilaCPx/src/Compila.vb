@@ -714,8 +714,8 @@ Public Class Compila
 
         Dim Inst, Qty As ArrayList, tmp As ArrayList
         Dim i, j As Integer
-        Dim mxInst As Integer
-        Dim cnt, mxQty, tStr As String
+        Dim mxQty As Integer
+        Dim cnt, mxInst, tStr As String
         Dim tP As Integer
         Inst = New ArrayList
         Qty = New ArrayList
@@ -723,21 +723,21 @@ Public Class Compila
         ' The last item is taken, all its copies are counted and removed, and this repeats until
         ' the list is empty.
         Do
-            mxInst = 1
-            mxQty = tmp.Item(tmp.Count - 1)
+            mxQty = 1
+            mxInst = tmp.Item(tmp.Count - 1)
             For i = tmp.Count - 2 To 0 Step -1
-                If tmp.Item(i) = mxQty Then mxInst = mxInst + 1
+                If tmp.Item(i) = mxInst Then mxQty = mxQty + 1
             Next
 
-            Inst.Add(mxQty)
-            Qty.Add(mxInst)
+            Inst.Add(mxInst)
+            Qty.Add(mxQty)
             For i = tmp.Count - 1 To 0 Step -1
-                If tmp.Item(i) = mxQty Then tmp.RemoveAt(i)
+                If tmp.Item(i) = mxInst Then tmp.RemoveAt(i)
             Next
             If tmp.Count = 0 Then Exit Do
         Loop
         '---ordene descendente
-        mxInst = Qty.Item(0)
+        mxQty = Qty.Item(0)
         j = 1
         ' This is a simple exchange sort, descending by count.
         For i = 0 To Qty.Count - 1
@@ -1334,11 +1334,11 @@ Public Class Compila
             End If
 
             If Arg.ToLower.StartsWith("di#8#") Then
-                Dim HexStr As String = "&o" & Arg.Substring(5)
-                If IsNumeric(HexStr) Then
+                Dim OctStr As String = "&o" & Arg.Substring(5)
+                If IsNumeric(OctStr) Then
                     ' The octal forms are passed on as &O text. VB's IsNumeric and conversions
                     ' accept that prefix.
-                    Arg = HexStr
+                    Arg = OctStr
                     Dim Ent As Integer
                     Try
                         Ent = CInt(Arg)
@@ -1354,12 +1354,12 @@ Public Class Compila
             End If
 
             If Arg.ToLower.StartsWith("di#2#") Then
-                Dim HexStr As String = Arg.Substring(5)
-                If IsNumeric(HexStr) Then
+                Dim BinStr As String = Arg.Substring(5)
+                If IsNumeric(BinStr) Then
 
                     Dim x As Integer
                     Try
-                        x = Convert.ToInt32(HexStr, 2)
+                        x = Convert.ToInt32(BinStr, 2)
                         Arg = x.ToString
                     Catch ex As Exception
                         UltimoError.NumLinea = -1
@@ -1410,9 +1410,9 @@ Public Class Compila
             End If
 
             If Arg.ToLower.StartsWith("i#8#") Then
-                Dim HexStr As String = "&o" & Arg.Substring(4)
-                If IsNumeric(HexStr) Then
-                    Arg = HexStr
+                Dim OctStr As String = "&o" & Arg.Substring(4)
+                If IsNumeric(OctStr) Then
+                    Arg = OctStr
                     Dim Corto As Short
                     Try
                         Corto = CShort(Arg)
@@ -1427,13 +1427,13 @@ Public Class Compila
             End If
 
             If Arg.ToLower.StartsWith("i#2#") Then
-                Dim HexStr As String = Arg.Substring(4)
+                Dim BinStr As String = Arg.Substring(4)
                 If IsNumeric(4) Then
 
 
                     Dim Ent As Short
                     Try
-                        Ent = Convert.ToInt16(HexStr, 2)
+                        Ent = Convert.ToInt16(BinStr, 2)
                         Arg = Ent.ToString
                     Catch ex As Exception
                         UltimoError.NumLinea = -1
