@@ -34,10 +34,10 @@ Namespace Global.ClassEQU
         Public Enum Tipo_de_EQU
             Indefinido
             INMEDIATO
-            D_Ent_rada
+            D_Entrada
             D_Salida
-            R_Ent_rada
-            R_Er_salida
+            R_Entrada
+            R_Salida
         End Enum
 
         Public Structure Modelo_EQU

@@ -2771,12 +2771,12 @@ Public Class Compila
                 If es.Length > 1 Then
                     .IsBool = True
                     .nBit = es(1)
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Ent_rada
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Entrada
                     .Talla = ClassEQU.ClassEQU.E_Talla.BOOL
                 Else
                     .IsBool = False
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Ent_rada
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Entrada
                 End If
                 ' A dotted address gives the byte part as Direc and the part after the dot as the
                 ' bit. Example: ai3.2 gives Direc 3 and nBit 2.
@@ -2793,12 +2793,12 @@ Public Class Compila
                 Else
                     .IsBool = False
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Er_salida
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Salida
                 End If
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
             ElseIf Arg.ToLower.StartsWith("i") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.I
-                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Ent_rada
+                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Entrada
                 es = Split(Arg.Substring(1, Arg.Length - 1), ".")
                 .Valor = CUInt(es(0))
                 .Direc = es(0)
@@ -2809,7 +2809,7 @@ Public Class Compila
                     .Talla = ClassEQU.ClassEQU.E_Talla.BOOL
                 Else
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Er_salida
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Salida
                     .IsBool = False
                 End If
             ElseIf Arg.ToLower.StartsWith("m") And Bsvl Then
@@ -2824,7 +2824,7 @@ Public Class Compila
                     .Talla = ClassEQU.ClassEQU.E_Talla.BOOL
                 Else
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Er_salida
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Salida
                     .IsBool = False
                 End If
             ElseIf Arg.ToLower.StartsWith("q") And Bsvl Then
@@ -2839,7 +2839,7 @@ Public Class Compila
                     .Talla = ClassEQU.ClassEQU.E_Talla.BOOL
                 Else
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Er_salida
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Salida
                     .IsBool = False
                 End If
             ElseIf Arg.ToLower.StartsWith("sm") And Bsvl Then
@@ -2854,7 +2854,7 @@ Public Class Compila
                 Else
                     .IsBool = False
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Ent_rada
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Entrada
                 End If
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
             ElseIf Arg.ToLower.StartsWith("v") And Bsvl Then
@@ -2869,19 +2869,19 @@ Public Class Compila
                 Else
                     .IsBool = False
                     .nBit = 0
-                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Er_salida
+                    .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Salida
                 End If
                 .Direc = Fix(Val(Arg.Substring(1, Arg.Length - 1)))
             ElseIf Arg.ToLower.StartsWith("tp") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.TP
-                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Ent_rada
+                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Entrada
                 .IsBool = False
                 .nBit = 0
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
                 .Valor = .Direc
             ElseIf Arg.ToLower.StartsWith("ct") And Bsvl Then
                 .Area = ClassEQU.ClassEQU.Area_de_EQU.CT
-                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Ent_rada
+                .ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Entrada
                 .nBit = 0
                 .Direc = Fix(Val(Arg.Substring(2, Arg.Length - 2)))
                 .Valor = .Direc
@@ -3198,13 +3198,13 @@ Public Class Compila
                 sTmp = sTmp.Substring(0, sTmp.IndexOf("."))
                 tEQU.Valor = Val(sTmp)
                 tEQU.Direc = tEQU.Valor
-                tEQU.ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Ent_rada
+                tEQU.ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.D_Entrada
             Else
                 tEQU.IsBool = False
                 tEQU.nBit = 0
                 tEQU.Valor = Val(EQUTok(0).Substring(2))
                 tEQU.Direc = tEQU.Valor
-                tEQU.ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Ent_rada
+                tEQU.ModbusArea = ClassEQU.ClassEQU.Tipo_de_EQU.R_Entrada
             End If
             tEQU.Variable = tEQU.Valor
             EQU.AddEQUFx(sNom, tEQU)
