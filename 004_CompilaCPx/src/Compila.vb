@@ -2971,7 +2971,7 @@ Public Class Compila
     ''' Values outside Int32 get SNG, outside Int16 get LNG, and everything else gets INT.
     ''' </summary>
     Private Function TallaPorValor(ByVal V As Double) As ClassEQU.ClassEQU.E_Talla
-        If (V < -3.4028234663852886E+38) Or (V > 3.4028234663852886E+38) Then
+        If (V < Single.MinValue) Or (V > Single.MaxValue) Then
             Return ClassEQU.ClassEQU.E_Talla.INT
         End If
         If (V < -2147483648) Or (V > 2147483647) Then
