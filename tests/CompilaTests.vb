@@ -86,7 +86,7 @@ Public Class CompilaTests
 
         C = Prepara("CP121", prg, Msgs)
         Assert.Equal(CByte(1), C.IdPLC)
-        Assert.Equal(19200, C.BuadiosCOM2)
+        Assert.Equal(19200, C.BaudiosCOM2)
         Assert.Equal("e", C.ParidadCOM2)
         Assert.Equal("1", C.StopBitsCOM2)
         Assert.Equal({"PANTALLA", "NIVEL", "CONSIGNA", "TOTAL", "PARCIAL", "CAUDAL", "CAUDAL_MAX", "MARCHA", "PARADA", "BOMBA", "ALARMA", "T_ARRANQUE"}, C.ListaEQUs)

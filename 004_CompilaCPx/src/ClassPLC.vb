@@ -13,7 +13,7 @@ Namespace Global.ClassPLC
 
         Public Property ModPLC As Integer
         Public Property RomReq As Integer
-        Public Property BuadiosCOM2 As Integer
+        Public Property BaudiosCOM2 As Integer
         Public Property PassProg As Integer
         Public Property VersionCompilador As Integer
         Public Property OffsetJumps As Integer
@@ -75,8 +75,8 @@ Namespace Global.ClassPLC
                 Case "m" : SalPRG(3) = 3
             End Select
             If _stopBits = "2" Then SalPRG(3) = SalPRG(3) Or &H4
-            SalPRG(4) = BuadiosCOM2 And &HFF
-            SalPRG(5) = (BuadiosCOM2 \ 256) And &HFF
+            SalPRG(4) = BaudiosCOM2 And &HFF
+            SalPRG(5) = (BaudiosCOM2 \ 256) And &HFF
             SalPRG(6) = DemCom(0)
             SalPRG(7) = DemCom(1)
             SalPRG(8) = SalPRG.Length And &HFF

@@ -297,7 +297,7 @@ Public Class Compila
             LC.StpCOM2 = value
         End Set
     End Property
-    Public Property BuadiosCOM2() As Integer
+    Public Property BaudiosCOM2() As Integer
         Get
             Return LC.BuadCom2
         End Get
@@ -2292,7 +2292,7 @@ Public Class Compila
                 CP121.ModPLC = Desc.ModeloPLC_Cargado 'Esto solo es válido para los PLC's. regular.
 
                 CP121.RomReq = Desc.ParaCmpl.BIOS
-                CP121.BuadiosCOM2 = BuadiosCOM2
+                CP121.BaudiosCOM2 = BaudiosCOM2
                 CP121.DemoraRtaCom(0) = LC.DemCom(0)
                 CP121.DemoraRtaCom(1) = LC.DemCom(1)
 
@@ -2309,7 +2309,7 @@ Public Class Compila
             Case "GSM"
                 CP121.ModPLC = Descriptor.Modelo_Modelos_PLC.GSM 'Esto solo es válido para los PLC's. regular.
                 CP121.RomReq = Desc.ParaCmpl.BIOS
-                CP121.BuadiosCOM2 = 9600
+                CP121.BaudiosCOM2 = 9600
                 CP121.DemoraRtaCom(0) = 10
                 CP121.DemoraRtaCom(1) = 10
 

@@ -212,10 +212,10 @@ Public Class clsCPGSM
     End Property
 
     ''' <summary>
-    ''' Buadios para COM2
+    ''' Baudios para COM2
     ''' </summary>
     ''' <returns></returns>
-    Public Property BuadiosCOM2 As Integer
+    Public Property BaudiosCOM2 As Integer
         Get
             Return lBaudiosCom2
         End Get
