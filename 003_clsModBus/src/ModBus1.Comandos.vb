@@ -602,7 +602,7 @@ Partial Public Class ModBus1
         ErRxCnt += 1
         GL.Sts.EsperandoRta = True
         GL.Sts.EnviandoPaq = False
-        GL.Sts.COM = Modelo_Sts_Comunicacion.EsperanoIdent
+        GL.Sts.COM = Modelo_Sts_Comunicacion.EsperandoIdent
         ' At 9600 baud this is 47.5 + 30, about 78 ms.
         Dim tmrEsperaSet As Integer = 456000 / GL.COM.Baudios + 30
         If LC.IsDisposed Then Return Modelo_Estados_Lectura.Libre

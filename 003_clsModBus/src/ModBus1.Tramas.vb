@@ -313,7 +313,7 @@ Partial Public Class ModBus1
                     Case Modelo_Sts_Comunicacion.EsperandoLectura
                         'Rta 0x, 1x, 3x, 4x 
                         UnPack(RxBytes, idxEco + LongTrama)
-                    Case Modelo_Sts_Comunicacion.EsperanoIdent
+                    Case Modelo_Sts_Comunicacion.EsperandoIdent
                         ' Byte 6 of the reply must exist before it is read.
                         If 6 + LongTrama + idxEco < 0 OrElse 6 + LongTrama + idxEco >= RxBytes.Length Then
                             RaiseEvent ErrorComunicacion(RxBytes.Length, RxBytes, Enu_Causa_Error.PocosBytes)

@@ -14,7 +14,7 @@ Friend Module ModuleGL
         EsperandoRtdoEsc
         EnviandoInterr
         EsperandoLectura
-        EsperanoIdent
+        EsperandoIdent
     End Enum
 
     Friend Structure S_Sts
