@@ -231,7 +231,7 @@ Public Class Compila
 
         Dim StpCOM2 As String
         Dim ParCOM2 As String
-        Dim BuadCom2 As Integer
+        Dim BaudCom2 As Integer
         Dim PassProg As Integer
     End Structure
 
@@ -299,10 +299,10 @@ Public Class Compila
     End Property
     Public Property BaudiosCOM2() As Integer
         Get
-            Return LC.BuadCom2
+            Return LC.BaudCom2
         End Get
         Set(ByVal value As Integer)
-            LC.BuadCom2 = value
+            LC.BaudCom2 = value
         End Set
     End Property
 
@@ -3043,7 +3043,7 @@ Public Class Compila
         ' Only the low byte is kept. Example: 300 And 255 gives 44.
         LC.DemCom(0) = CByte(Datos.GetIni("DESCRIPTION", "DEMCOM1", 0) And 255)
         LC.DemCom(1) = CByte(Datos.GetIni("DESCRIPTION", "DEMCOM2", 0) And 255)
-        LC.BuadCom2 = Datos.GetIni("DESCRIPTION", "BUDCOM2", 9600)
+        LC.BaudCom2 = Datos.GetIni("DESCRIPTION", "BUDCOM2", 9600)
         LC.StpCOM2 = Datos.GetIni("DESCRIPTION", "STPCOM2", "1")
         LC.ParCOM2 = Datos.GetIni("DESCRIPTION", "PARCOM2", "n")
         LC.PassProg = Datos.GetIni("DESCRIPTION", "PassProg", 0)
