@@ -12,7 +12,7 @@ Public Class ProgramTests
     Public Sub New()
         If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
         Directory.CreateDirectory(Dir)
-        For Each A As String In {"Ejemplos/Ejemplo_GSM.prg", "GSM_ROM_100.DSC"}
+        For Each A As String In {"Ejemplos/Ejemplo_GSM.prg", "GSM_ROM_100.DSC", "Ejemplos/Ejemplo_CP121.prg", "CP121_ROM_100.DSC"}
             File.Copy(Path.Combine(Bin, A), Path.Combine(Dir, Path.GetFileName(A)))
         Next
         F.Show() ' Load: GL.frmMain, the operators, the first serial port
@@ -63,6 +63,12 @@ Public Class ProgramTests
         Dim S As String = File.ReadAllText(Prg)
         Assert.StartsWith(Orig.Substring(0, Orig.IndexOf("00000000 ")), S)
         Assert.EndsWith("00001001 " & vbTab & "RET" & vbCrLf & "00002001 " & vbTab & "END" & vbCrLf, S)
+
+        ' Another source opened with the focus in the second tab: its tabs are shown, Tab 0 selected
+        F.tabPrg.SelectedIndex = 1 : F.Activate() : Ed(1).Focus()
+        Assert.True(F.Abrir(Path.Combine(Dir, "Ejemplo_CP121.prg")))
+        Assert.Equal(0, F.tabPrg.SelectedIndex)
+        Assert.Equal("Nodo GSM Prog - Ejemplo_CP121.prg", F.Text)
     End Sub
 
     <Fact>

@@ -51,6 +51,7 @@ Public Class frmMain
             Tabs(nTab).Add(If(L.Length > 9, L.Substring(9), ""))
         Next
         If Tabs.Count = 0 Then Tabs.Add(0, New List(Of String))
+        tabPrg.SelectedIndex = 0    'con el foco en una pestaña posterior, Clear deja a tabPrg leer una pestaña ya quitada
         tabPrg.TabPages.Clear()
         For Each T As KeyValuePair(Of Integer, List(Of String)) In Tabs
             NuevaPestaña("Tab " & T.Key.ToString, String.Join(vbCrLf, T.Value.ToArray), T.Key)
